@@ -20,6 +20,12 @@ Public Class SBasisDiag
     ''' TL_Mainform.Global_Busprotokoll.
     ''' </summary>
     Public ZW_Busprotokoll As Short
+    ''' <summary>Index of ListBox_Busprotocol, ZW_Busprotokoll and TL_Mainform.Global_Busprotokoll.</summary>
+    Public Enum Busprotocol As Short
+        Stx_etx = 0
+        ModBus = 1
+        profibus = 2
+    End Enum
     <StructLayout(LayoutKind.Sequential, Pack:=1)>
     Private Structure DCB_alt
         Private DCBlength As Integer
