@@ -125,9 +125,9 @@ Public Class TL_Mainform
 
 
     'Variablen Definitionen
-    Public Const String_Min_Var_Len = ""
-    Public Const String_Max_Var_Len = ""
-    Public Const String_Max_Var_Len_Profi = ""
+    Public Const String_Min_Var_Len = Chr(1) & Chr(1) & Chr(2) & Chr(2) & Chr(2) & Chr(1) & Chr(1) & Chr(1) & Chr(3) & Chr(8) & Chr(1)
+    Public Const String_Max_Var_Len = Chr(4) & Chr(1) & Chr(4) & Chr(6) & Chr(11) & Chr(3) & Chr(5) & Chr(10) & Chr(12) & Chr(8) & Chr(8)
+    Public Const String_Max_Var_Len_Profi = Chr(4) & Chr(1) & Chr(4) & Chr(6) & Chr(11) & Chr(3) & Chr(5) & Chr(10) & Chr(12) & Chr(8) & Chr(8)
     Private Const Max_Vari As Short = 8S 'Maximale Anzahl Variablen
     Private Const maxvariablenlaenge As Short = 10S
     Public Shared ActualVari As Integer 'Für on Timer_Profibus_zyklus_ClassEvent

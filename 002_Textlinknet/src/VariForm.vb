@@ -295,12 +295,12 @@ Public Class VariForm
         Dim ausgabe As Integer
         ausgabe = wert
 
-        Laenge_min = Asc(Mid("", typ + 1, 1)) 'Man nimmt die ACSII-Codes als Tabelle.
+        Laenge_min = Asc(Mid(String_Min_Var_Len, typ + 1, 1)) 'Man nimmt die ACSII-Codes als Tabelle.
 
         If Global_Busprotokoll = 0 Then
-            Laenge_max = Asc(Mid("", typ + 1, 1))
+            Laenge_max = Asc(Mid(String_Max_Var_Len, typ + 1, 1))
         Else
-            Laenge_max = Asc(Mid("", typ + 1, 1))
+            Laenge_max = Asc(Mid(String_Max_Var_Len_Profi, typ + 1, 1))
         End If
 
         If wert < Laenge_min Then
@@ -325,10 +325,10 @@ Public Class VariForm
 
         If Global_Busprotokoll = 0 Then
 
-            Element.maxlength = Asc(Mid("", VTyp + 1, 1))    'Max länge einstellen
+            Element.maxlength = Asc(Mid(String_Max_Var_Len, VTyp + 1, 1))    'Max länge einstellen
         Else
-            Element.maxlength = Asc(Mid("", VTyp + 1, 1))
-            Vinhalt = Mid(VInhalt, 1, Asc(Mid("", VTyp + 1, 1))) 'Überschüssigen Ballast abschneiden.
+            Element.maxlength = Asc(Mid(String_Max_Var_Len_Profi, VTyp + 1, 1))
+            Vinhalt = Mid(VInhalt, 1, Asc(Mid(String_Max_Var_Len_Profi, VTyp + 1, 1))) 'Überschüssigen Ballast abschneiden.
         End If
 
         TL_Vari.Nkomma = 0  'Default auf null gesetzt.
