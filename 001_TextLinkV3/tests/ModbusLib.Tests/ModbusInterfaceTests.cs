@@ -30,7 +30,11 @@ namespace ModbusLib.Tests
             process.Start();
             process.BeginOutputReadLine();
             process.BeginErrorReadLine();
-            Assert.True(ready.WaitOne(20000), "stand-in did not start: " + output);
+            if (!ready.WaitOne(20000))
+            {
+                Dispose();
+                Assert.Fail("stand-in did not start: " + output);
+            }
         }
 
         public static int FreePort()
