@@ -11,7 +11,7 @@ namespace TTextLink_V3.Model {
         public int Start { get { return _varStart; } }
         public int End { get { return _varStart + _length; } }
 
-        public TempVar (RichTextBox rtb, char c, int startIndex) {
+        public TempVar (RichTextBox rtb, char c, int startIndex = 0) {
             _number = TextLink_V3.Model.MVariable.GetIndexForChar(c);
             _length = 0;
             _varStart = -1;

@@ -55,7 +55,7 @@ namespace TextLink_V3.Model
 						}
 					}
 
-					char escCharActuall = output.SelectedText[0];
+					char escCharActuall = output.Text[i];
 
 					// is a variable
 					if (MVariable.IsVarChar(escCharActuall))
@@ -74,7 +74,7 @@ namespace TextLink_V3.Model
 						}
 					}
 					// is a new line
-					else if (output.SelectedText[0] == '\n')
+					else if (escCharActuall == '\n')
 					{
 						if (lineCharCount < 40)
 						{
@@ -85,7 +85,7 @@ namespace TextLink_V3.Model
 					// is a normal char
 					else
 					{
-						result += output.SelectedText[0].ToString();
+						result += escCharActuall.ToString();
 						lineCharCount++;
 					}
 				}

@@ -276,7 +276,7 @@ namespace TextLink_V3.Model
 
 		public ClipBoardData GetCopyDataObject(string selection)
 		{
-			return new ClipBoardData(selection, ActivePage.VariableSet);
+			return new ClipBoardData(ModelRtbFunctions.RepairRtf(selection), ActivePage.VariableSet);
 		}
 
 		public void SetPasteDateObject(string text, int selectionStart, int selectionLength)

@@ -1,4 +1,5 @@
 using System.Drawing;
+using System.Text.RegularExpressions;
 using System.Windows.Forms;
 
 namespace TextLink_V3.Model
@@ -29,8 +30,9 @@ namespace TextLink_V3.Model
 				Application.Exit();
 			}
 
-			_normalFont = new Font(_privateFontCollection.Families[0], 16.800001f, FontStyle.Regular);
-			_varFont = new Font(_privateFontCollection.Families[1], 16 * 0.75f, FontStyle.Regular);
+			// by the family's name: Mono's libgdiplus cannot measure a font made from a private family
+			_normalFont = new Font(_privateFontCollection.Families[0].Name, 16.800001f, FontStyle.Regular);
+			_varFont = new Font(_privateFontCollection.Families[1].Name, 16 * 0.75f, FontStyle.Regular);
 		}
 
 		private void removeUselessVariables(RichTextBox rtb)
@@ -72,7 +74,7 @@ namespace TextLink_V3.Model
 			using (RichTextBox rtb = new RichTextBox())
 			{
 				rtb.WordWrap = false;
-				rtb.Rtf = rtf;
+				rtb.Rtf = RepairRtf(rtf);
 				for (int i = 0; i < 8; i++)
 				{
 					rtb.SelectionLength = 0;
@@ -109,7 +111,7 @@ namespace TextLink_V3.Model
 				}
 
 				removeUselessVariables(rtb);
-				rtb.SelectAll();
+				rtb.Select(0, rtb.TextLength);
 				rtb.SelectionFont = _normalFont;
 				for (int i = 0; i < 8; i++)
 				{
@@ -123,8 +125,17 @@ namespace TextLink_V3.Model
 						System.Console.WriteLine("eindex = " + i + " selection $" + rtb.SelectedRtf + "$");
 					}
 				}
-				return rtb.Rtf;
+				return RepairRtf(rtb.Rtf);
 			}
+		}
+
+		// Mono's RichTextBox writes a variable's char (①..⑧) as \'2460, which it reads back as "$60",
+		// and ends with one \par more than it reads back: give such RTF the form that reads back alike.
+		public static string RepairRtf(string rtf)
+		{
+			if (!rtf.Contains(@"{\*\generator Mono RichTextBox;}")) { return rtf; }
+			rtf = Regex.Replace(rtf, @"\\'246([0-7])", m => @"\u" + (0x2460 + m.Groups[1].Value[0] - '0') + "?");
+			return Regex.Replace(rtf, @"\\par\s*}\s*$", "}");
 		}
 
 		public void AdjustSelection(string rtf, int selectionStart, int selectionLength,
@@ -132,7 +143,7 @@ namespace TextLink_V3.Model
 		{
 			using (RichTextBox rtb = new RichTextBox())
 			{
-				rtb.Rtf = rtf;
+				rtb.Rtf = RepairRtf(rtf);
 				rtb.Select(selectionStart, selectionLength);
 				if (rtb.SelectionStart != -1)
 				{

@@ -9,7 +9,7 @@ using System.Threading;
 using UsbTools;
 using UsbTools.Usb;
 using ModbusLib;
-using ModbusLib.ModbusBase;
+using static ModbusLib.ModbusBase;
 
 namespace TextLink_V3.Model
 {
