@@ -47,6 +47,9 @@ namespace TextLink_V3.View
 		public void SetProgress(int progress)
 		{
 			_progress.Value = Math.Max(0, Math.Min(100, progress));
+			// draw now: the progress messages keep the queue busy
+			Refresh();
+			foreach (Control control in Controls) { control.Update(); }
 		}
 	}
 }
