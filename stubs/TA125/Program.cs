@@ -37,6 +37,8 @@ namespace TA125
             switch (protocol)
             {
                 case "modbus": side = new RtuSide(slave, address); break;
+                case "stx": side = new StxEtxSide(display); break;
+                case "profibus": side = new ProfibusSide(display, address); break;
                 default: Console.WriteLine("protocol not available: " + protocol); return 2;
             }
 

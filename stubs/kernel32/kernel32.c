@@ -36,8 +36,9 @@ typedef struct {
 #define PURGE_RXCLEAR 0x8
 
 static COMMTIMEOUTS timeouts[1024];
+static char opened[1024]; /* only handles from CreateFile count: 0 and -1 are never valid, as on Windows */
 
-static int valid(int h) { return h >= 0 && h < 1024 && fcntl(h, F_GETFD) != -1; }
+static int valid(int h) { return h > 0 && h < 1024 && opened[h]; }
 
 static const struct { int baud; speed_t speed; } speeds[] = {
     {300, B300}, {600, B600}, {1200, B1200}, {2400, B2400}, {4800, B4800}, {9600, B9600},
@@ -54,13 +55,18 @@ int CreateFile(const char *name, int access, int share, int sa, int disposition,
     int h = open(name, O_RDWR | O_NOCTTY);
     if (h < 0) return -1; /* INVALID_HANDLE_VALUE */
     /* share mode 0: exclusive, as Windows opens a COM port */
-    if (h >= 1024 || (share == 0 && flock(h, LOCK_EX | LOCK_NB) != 0)) { close(h); return -1; }
+    if (h == 0 || h >= 1024 || (share == 0 && flock(h, LOCK_EX | LOCK_NB) != 0)) { close(h); return -1; }
     if (tcgetattr(h, &tio) == 0) { cfmakeraw(&tio); tcsetattr(h, TCSANOW, &tio); }
     memset(&timeouts[h], 0, sizeof timeouts[h]);
+    opened[h] = 1;
     return h;
 }
 
-int CloseHandle(int h) { return close(h) == 0; }
+int CloseHandle(int h) {
+    if (!valid(h)) return 0;
+    opened[h] = 0;
+    return close(h) == 0;
+}
 
 int ClearCommError(int h, int lpErrors, int lpStat) { return valid(h); /* a pty has no error state */ }
 
@@ -76,7 +82,7 @@ int PurgeComm(int h, int flags) {
 int GetCommState(int h, DCB *dcb) {
     struct termios tio;
     speed_t sp;
-    if (tcgetattr(h, &tio) != 0) return 0;
+    if (!valid(h) || tcgetattr(h, &tio) != 0) return 0;
     memset(dcb, 0, sizeof *dcb);
     dcb->DCBlength = sizeof *dcb;
     sp = cfgetospeed(&tio);
@@ -131,7 +137,7 @@ int SetCommState(int h, DCB *dcb) {
     struct termios tio;
     size_t i;
     static const tcflag_t sizes[] = {CS5, CS6, CS7, CS8};
-    if (tcgetattr(h, &tio) != 0) return 0;
+    if (!valid(h) || tcgetattr(h, &tio) != 0) return 0;
     for (i = 0; i < sizeof speeds / sizeof speeds[0] && speeds[i].baud != dcb->BaudRate; i++) {}
     if (i == sizeof speeds / sizeof speeds[0] || dcb->ByteSize < 5 || dcb->ByteSize > 8 || dcb->Parity > 4)
         return 0;
@@ -149,55 +155,32 @@ int SetCommTimeouts(int h, COMMTIMEOUTS *t) {
     return 1;
 }
 
-/* Waits for n bytes at most ReadTotalTimeoutMultiplier * n + ReadTotalTimeoutConstant ms (no
- * limit when both are 0) and returns what arrived by then. */
-int ReadFile(int h, unsigned char *buf, int n, int *nRead, int overlapped) {
+/* Moves n bytes within multiplier * n + constant ms (no limit when both are 0); on time-out the
+ * call succeeds with what was moved by then, as the Windows calls do. */
+static int transfer(int h, unsigned char *buf, int n, int *count, int reading) {
     COMMTIMEOUTS *t;
     long long total, deadline;
-    int got = 0;
-    *nRead = 0;
+    *count = 0;
     if (!valid(h)) return 0;
     t = &timeouts[h];
-    total = (long long)t->ReadTotalTimeoutMultiplier * n + t->ReadTotalTimeoutConstant;
+    total = reading ? (long long)t->ReadTotalTimeoutMultiplier * n + t->ReadTotalTimeoutConstant
+                    : (long long)t->WriteTotalTimeoutMultiplier * n + t->WriteTotalTimeoutConstant;
     deadline = now_ms() + total;
-    while (got < n) {
-        struct pollfd p = {h, POLLIN, 0};
+    while (*count < n) {
+        struct pollfd p = {h, reading ? POLLIN : POLLOUT, 0};
         long long left = total ? deadline - now_ms() : -1;
         int r;
         if (total && left <= 0) break;
         r = poll(&p, 1, (int)left);
         if (r == 0) break;
-        if (r < 0) return 0;
-        r = read(h, buf + got, n - got);
+        r = r < 0 ? -1 : reading ? read(h, buf + *count, n - *count) : write(h, buf + *count, n - *count);
         if (r < 0) return 0;
         if (r == 0) break; /* the other end has gone */
-        got += r;
-        *nRead = got;
+        *count += r;
     }
     return 1;
 }
 
-/* Writes n bytes within WriteTotalTimeoutMultiplier * n + WriteTotalTimeoutConstant ms. */
-int WriteFile(int h, const unsigned char *buf, int n, int *nWritten, int overlapped) {
-    COMMTIMEOUTS *t;
-    long long total, deadline;
-    int done = 0;
-    *nWritten = 0;
-    if (!valid(h)) return 0;
-    t = &timeouts[h];
-    total = (long long)t->WriteTotalTimeoutMultiplier * n + t->WriteTotalTimeoutConstant;
-    deadline = now_ms() + total;
-    while (done < n) {
-        struct pollfd p = {h, POLLOUT, 0};
-        long long left = total ? deadline - now_ms() : -1;
-        int r;
-        if (total && left <= 0) return 0;
-        r = poll(&p, 1, (int)left);
-        if (r <= 0) return 0;
-        r = write(h, buf + done, n - done);
-        if (r < 0) return 0;
-        done += r;
-        *nWritten = done;
-    }
-    return 1;
-}
+int ReadFile(int h, unsigned char *buf, int n, int *nRead, int overlapped) { return transfer(h, buf, n, nRead, 1); }
+
+int WriteFile(int h, unsigned char *buf, int n, int *nWritten, int overlapped) { return transfer(h, buf, n, nWritten, 0); }

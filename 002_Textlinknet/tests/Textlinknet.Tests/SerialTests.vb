@@ -1,0 +1,177 @@
+Imports System.Collections.Generic
+Imports System.Diagnostics
+Imports System.Linq
+Imports System.Reflection
+Imports System.Text
+
+''' <summary>
+''' Textlink.net on COM7 (kernel32 stand-in: the file COM7 in the working folder, a new one for each test) against
+''' the TA125 stand-in, which links its pseudo-terminal there, through SBasisDiag and TL_Mainform as the menus call them.
+''' </summary>
+Public Class SerialTests
+    Private Const Address As Byte = 5
+
+    ' Starts the TA125 stand-in in one protocol on COM7 in a new working folder (no protocol: none, COM7 absent).
+    Private NotInheritable Class StandIn
+        Implements IDisposable
+        Private ReadOnly folder As String = Environment.CurrentDirectory, work As String
+        Private ReadOnly process As Process
+        Private ReadOnly log As New StringBuilder()
+
+        Public Sub New(protocol As String, busprotocol As Short)
+            Environment.CurrentDirectory = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "ta125-" & Guid.NewGuid().ToString("N"))).FullName
+            Dim link As String = Path.Combine(Environment.CurrentDirectory, "COM7")
+            work = Environment.CurrentDirectory
+            TL_Mainform.ComPort_Settings = If(busprotocol = 2, "7,9600,8,E,1,512", "7,9600,8,N,1,512")
+            TL_Mainform.Global_Busprotokoll = busprotocol
+            TL_Mainform.Global_BusAdresse = Address
+            If protocol Is Nothing Then Exit Sub
+            Dim exe As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TA125.exe")
+            process = New Process With {.StartInfo = New ProcessStartInfo("mono", """" & exe & """ --com """ & link & """ --protocol " & protocol & " --address " & Address) With
+                {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}}
+            AddHandler process.OutputDataReceived, AddressOf Collect
+            AddHandler process.ErrorDataReceived, AddressOf Collect
+            process.Start()
+            process.BeginOutputReadLine()
+            process.BeginErrorReadLine()
+            Assert.True(WaitFor("Serial side"), "stand-in did not start: " & Output)
+        End Sub
+
+        Private Sub Collect(sender As Object, e As DataReceivedEventArgs)
+            SyncLock log
+                log.AppendLine(e.Data)
+            End SyncLock
+        End Sub
+
+        Public ReadOnly Property Output As String
+            Get
+                SyncLock log
+                    Return log.ToString()
+                End SyncLock
+            End Get
+        End Property
+
+        Public Function WaitFor(text As String) As Boolean
+            Dim until As Date = Now.AddSeconds(20)
+            While Not Output.Contains(text)
+                If Now > until Then Return False
+                Threading.Thread.Sleep(50)
+            End While
+            Return True
+        End Function
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Environment.CurrentDirectory = folder
+            Try
+                If process IsNot Nothing Then process.Kill() : process.WaitForExit(5000)
+                Directory.Delete(work, True)
+            Catch ex As Exception When TypeOf ex Is InvalidOperationException OrElse TypeOf ex Is IOException
+            End Try
+        End Sub
+    End Class
+
+    ' Answers every message box with Yes (OK) as a user would, keeping its text; cancels the progress box on request.
+    Private NotInheritable Class User
+        Implements IDisposable
+        Public ReadOnly Messages As New List(Of String)
+        Public CancelProgress As Boolean
+        Private WithEvents Clock As New Timer With {.Interval = 100, .Enabled = True}
+
+        Private Sub Clock_Tick(sender As Object, e As EventArgs) Handles Clock.Tick
+            For Each f As Form In Application.OpenForms.Cast(Of Form)().ToList()
+                If f.GetType().Name = "MessageBoxForm" Then
+                    Messages.Add(CStr(f.GetType().GetField("msgbox_text", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f)))
+                    f.DialogResult = DialogResult.Yes
+                ElseIf CancelProgress AndAlso TypeOf f Is Busy_Box Then
+                    DirectCast(f, Busy_Box).ButtonCancel.PerformClick()
+                End If
+            Next
+        End Sub
+
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Clock.Dispose()
+        End Sub
+    End Class
+
+    Private Shared Function ShowMainform() As TL_Mainform
+        Dim settings As String = TL_Mainform.ComPort_Settings, protocol As Short = TL_Mainform.Global_Busprotokoll
+        Dim form As New TL_Mainform()
+        form.Show()
+        ' MainForm_Load reads the saved settings: the test's ones count.
+        TL_Mainform.ComPort_Settings = settings
+        TL_Mainform.Global_Busprotokoll = protocol
+        TL_Mainform.Global_BusAdresse = Address
+        Return form
+    End Function
+
+    <Fact>
+    Public Sub StxEtx_CheckConnection_FindsTheTa125()
+        Using standIn As New StandIn("stx", 0), user As New User(), form As TL_Mainform = ShowMainform()
+            form.MenuItem_CheckConnection.PerformClick()
+            Assert.Equal("Online", form.StatusBar_main.Panels(2).Text)
+            Assert.Equal({"Connection to TA125 is ok"}, user.Messages)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Modbus_Verbindungschnelltest_GetsTheTextWriteAcknowledged()
+        Using standIn As New StandIn("modbus", 1), user As New User(), dialog As New SBasisDiag()
+            Assert.Equal(Chr(6), dialog.Verbindungschnelltest(1))
+            Assert.True(standIn.WaitFor("TA125 received: .." & vbLf), standIn.Output)
+            Assert.Empty(user.Messages)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Profibus_InitSlave_MakesTheSlaveReadyForDataExchange()
+        Using standIn As New StandIn("profibus", 2), user As New User(), dialog As New SBasisDiag()
+            ' "2": the TI125 answers the init telegram, the slave is not yet parameterised and configured.
+            Assert.Equal("2", dialog.Verbindungschnelltest(2))
+            dialog.ZW_Busprotokoll = SBasisDiag.Busprotocol.profibus
+            dialog.Button_initSlave_Click(dialog.Button_initSlave, EventArgs.Empty)
+            Assert.Equal("Slave ready", dialog.Button_initSlave.Text)
+            Assert.Equal(Chr(6), dialog.Verbindungschnelltest(2))
+            Assert.Empty(user.Messages)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub StxEtx_UploadThenPageRecall_ShowsTheStoredPage()
+        Using standIn As New StandIn("stx", 0), user As New User(), form As TL_Mainform = ShowMainform()
+            form.TextBoxPage.Text = "Hello TA125"
+            form.MenuItem_Upload.PerformClick()
+            Assert.True(standIn.WaitFor("TA125 received: <ESC>[2J<ESC>[H<ESC>[0m " & vbLf), standIn.Output)
+            Assert.Contains("TA125 page 1 stored: <ESC>[2J<ESC>[H<ESC>[0mHello TA125" & vbLf, standIn.Output)
+            Dim recalled As Integer = standIn.Output.Length
+            form.CB_PageRecall.SelectedIndex = 0
+            Assert.True(standIn.WaitFor("TA125 received: <ESC>[1T"), standIn.Output)
+            Assert.Contains("  |Hello TA125 ", standIn.Output.Substring(recalled))
+            Assert.Empty(user.Messages)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub StxEtx_Erase_ErasesPagesUntilCancelled()
+        Using standIn As New StandIn("stx", 0), user As New User(), form As TL_Mainform = ShowMainform()
+            user.CancelProgress = True
+            form.MenuItem_Erase.PerformClick()
+            Assert.Equal({"Are you sure to erase all Pages on TA125?"}, user.Messages)
+            Assert.True(standIn.WaitFor("TA125 page 1 erased"), standIn.Output)
+            Assert.DoesNotContain("TA125 page 255 erased", standIn.Output)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub NoPort_TestAndCheckConnection_ReportNoConnection()
+        Using standIn As New StandIn(Nothing, 0), user As New User(), form As TL_Mainform = ShowMainform(), dialog As New SBasisDiag()
+            dialog.Show()
+            dialog.TabControl1.SelectedTab = dialog.TabPage2
+            dialog.ButtonTest.PerformClick()
+            Assert.Equal("not ready", dialog.lbCCommAntwort.Text)
+            Assert.Equal("Serial port is not ready", dialog.Failure_Label.Text)
+            form.MenuItem_CheckConnection.PerformClick()
+            Assert.Equal("Offline", form.StatusBar_main.Panels(2).Text)
+            Assert.Equal({"ComPort is not available", "No Connection to TA125"}, user.Messages)
+        End Using
+    End Sub
+End Class
