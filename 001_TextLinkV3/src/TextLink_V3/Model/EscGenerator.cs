@@ -34,7 +34,7 @@ namespace TextLink_V3.Model
 				for (int i = 0; i < output.Text.Length; i++)
 				{
 					output.Select(i, 1);
-					Color currentColor = output.SelectionColor;
+					Color currentColor = Array.Find(new[] { Color.Black, Color.Blue, Color.Red }, c => c.ToArgb() == output.SelectionColor.ToArgb());
 
 					if (currentColor != lastColor)
 					{

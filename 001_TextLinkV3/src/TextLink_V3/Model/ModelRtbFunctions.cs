@@ -190,7 +190,7 @@ namespace TextLink_V3.Model
 				// if the begin of the text is selected, the selection is set to the begin anyway.
 				rv = false;
 			}
-			else if (start == rtb.Text.Length)
+			else if (start >= rtb.Text.Length)
 			{
 				// if the end of the text is selected, the selection is set to the end anyway.
 				rv = false;
@@ -198,8 +198,8 @@ namespace TextLink_V3.Model
 			else
 			{
 				rtb.Select(start - 1, 2);
-				char left = rtb.SelectedText[0];
-				char right = rtb.SelectedText[1];
+				char left = rtb.Text[start - 1];
+				char right = rtb.Text[start];
 
 				if (MVariable.IsVarChar(left) && MVariable.IsVarChar(right) && left == right)
 				{

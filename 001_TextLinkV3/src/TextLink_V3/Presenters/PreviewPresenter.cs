@@ -97,9 +97,9 @@ namespace TextLink_V3.Presenters
 						char c = _chars[row, column];
 						Color color = _colors[row, column];
 						float x = column * cellWidth, y = row * cellHeight / scale;
-						bool inverse = color == Color.Red;
+						bool inverse = color.ToArgb() == Color.Red.ToArgb();
 						if (inverse) { g.FillRectangle(foreBrush, x, y, cellWidth, cellHeight / scale); }
-						if (c == '\0' || (color == Color.Blue && !_blinkOn)) { continue; }
+						if (c == '\0' || (color.ToArgb() == Color.Blue.ToArgb() && !_blinkOn)) { continue; }
 						g.DrawString(c.ToString(), font, inverse ? backBrush : foreBrush, x - cellWidth * 0.15f, y);
 					}
 				}
