@@ -251,7 +251,7 @@ Public Class TL_Mainform
                 File_save(Me.TextBoxPage, CType(TextBoxPage.Container, System.EventArgs))
             Case Else
                 Call PageArray_u_VariArray2rtfBox()                         '--> Seite in RTFBox
-                Me.RTFBox_Anzeige.SaveFile(Me.Text)
+                Me.RTFBox_Anzeige.SaveFile(Me.Text, RichTextBoxStreamType.RichText)
                 Call Vorschau_erstellen()
         End Select
 
@@ -1253,7 +1253,7 @@ Public Class TL_Mainform
         If FileSaveTemp.FileName <> "" Then
 
             Call PageArray_u_VariArray2rtfBox()                         '--> Seite in RTFBox
-            Me.RTFBox_Anzeige.SaveFile(FileSaveTemp.FileName)
+            Me.RTFBox_Anzeige.SaveFile(FileSaveTemp.FileName, RichTextBoxStreamType.RichText)
             Textlink_Modified = False
             Vorschau_erstellen()
         End If
@@ -1289,10 +1289,10 @@ Public Class TL_Mainform
 
         Do While index < VarStartstelle
             NextpageZ += Len(SuperZeichen_Pagedefinition)
-            index = Me.RTFBox_Anzeige.Find(vbCr, NextpageZ, RichTextBoxFinds.NoHighlight)
+            index = Me.RTFBox_Anzeige.Text.IndexOf(vbLf, NextpageZ)
             Me.RTFBox_Anzeige.Select(NextpageZ, index - NextpageZ)
             temppage = Seitenfilter(Me.RTFBox_Anzeige.SelectedText)
-            NextpageZ = Me.RTFBox_Anzeige.Find(vbCr, NextpageZ, RichTextBoxFinds.None)
+            NextpageZ = Me.RTFBox_Anzeige.Text.IndexOf(vbLf, NextpageZ)
             index = Me.RTFBox_Anzeige.Find(SuperZeichen_Pagedefinition, NextpageZ - 1, RichTextBoxFinds.None)
             If index = -1 Then
                 'Letzte Seite: Ende ist der Variablenbereich

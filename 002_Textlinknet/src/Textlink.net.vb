@@ -162,7 +162,7 @@ Module Allgemeinefkt
         Encode_Unsigned16 = Chr(HexString2DecZahl(Mid(TempPuf, 1, 2))) + Chr(HexString2DecZahl(Mid(TempPuf, 3, 2))) + Chr(0) + Chr(0)
     End Function
 
-    Public Function Encode_Unsigned32(ByVal Var As Integer) As String
+    Public Function Encode_Unsigned32(ByVal Var As Long) As String
         Dim TempPuf As String
         TempPuf = Format_DecString2HexString(Var, 8)
         Encode_Unsigned32 = Chr(HexString2DecZahl(Mid(TempPuf, 1, 2))) + Chr(HexString2DecZahl(Mid(TempPuf, 3, 2))) + Chr(HexString2DecZahl(Mid(TempPuf, 5, 2))) + Chr(HexString2DecZahl(Mid(TempPuf, 7, 2)))

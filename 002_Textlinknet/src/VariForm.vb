@@ -463,7 +463,7 @@ Public Class VariForm
                 Dim Zahl As Long
                 If IsNumeric(VInhalt) Then
                     Zahl = CLng(VInhalt)
-                    If Zahl >= 0 And Zahl <= 4294967296L Then
+                    If Zahl >= 0 And Zahl <= 4294967295L Then
                         TL_Vari.Code = Encode_Unsigned32(Zahl)
                         TL_Vari.Inhalt = Mid(Zahl.ToString, 1, TL_Vari.VLaenge)
                         ergebnis = True
