@@ -169,8 +169,10 @@ public class PageTests
 			model.SetTiParameter(parameter);
 			Assert.True(model.DataModifiedAfterLastSave());
 			model.SetFilePath(path);
+			bool toldTheView = false;
+			model.Changed += (s, e) => toldTheView = !model.DataModifiedAfterLastSave();
 			model.SaveData();
-			Assert.False(model.DataModifiedAfterLastSave());
+			Assert.True(toldTheView);
 
 			var loaded = new MainModel();
 			loaded.SetFilePath(path);

@@ -319,6 +319,7 @@ namespace TextLink_V3.Model
 		public void SaveData()
 		{
 			_config.Save(_filePath);
+			ChangedEvent();   // the view asks at close only while the data differs from the file
 		}
 
 		public void LoadData()

@@ -52,14 +52,22 @@ namespace TextLink_V3.Presenters
 				rtb.Rtf = _model.GetRtf().Rtf;
 				string text = rtb.Text;
 				int line = 0, column = 0, varPosition = 0;
+				Color attribute = Color.Black;
 				for (int i = 0; i < text.Length && line < 4; i++)
 				{
+					// as the ESC sequence does: black, blue and red switch the attribute, it holds until the next
+					rtb.Select(i, 1);
+					int argb = rtb.SelectionColor.ToArgb();
+					foreach (Color color in new[] { Color.Black, Color.Blue, Color.Red })
+					{
+						if (color.ToArgb() == argb) { attribute = color; }
+					}
+
 					char c = text[i];
 					if (c == '\n') { line++; column = 0; continue; }
 					if (column >= Columns) { continue; }
 
-					rtb.Select(i, 1);
-					_colors[line, column] = rtb.SelectionColor;
+					_colors[line, column] = attribute;
 					if (MVariable.IsVarChar(c))
 					{
 						varPosition = (i > 0 && text[i - 1] == c) ? varPosition + 1 : 0;
@@ -97,9 +105,9 @@ namespace TextLink_V3.Presenters
 						char c = _chars[row, column];
 						Color color = _colors[row, column];
 						float x = column * cellWidth, y = row * cellHeight / scale;
-						bool inverse = color.ToArgb() == Color.Red.ToArgb();
+						bool inverse = color == Color.Red;
 						if (inverse) { g.FillRectangle(foreBrush, x, y, cellWidth, cellHeight / scale); }
-						if (c == '\0' || (color.ToArgb() == Color.Blue.ToArgb() && !_blinkOn)) { continue; }
+						if (c == '\0' || (color == Color.Blue && !_blinkOn)) { continue; }
 						g.DrawString(c.ToString(), font, inverse ? backBrush : foreBrush, x - cellWidth * 0.15f, y);
 					}
 				}
