@@ -3,13 +3,15 @@
 // - FDL status request (FC 'I'): answered with FC 0.
 // - Slave diagnosis (DSAP 60): Station_status_1 (byte 9 of the reply) is 0 once the slave has been
 //   parameterised (DSAP 61) and configured (DSAP 62), which get the short acknowledgement E5.
-// - Data exchange (no SAPs, 34 output bytes): byte 0 is the handshake; a toggled bit 0 marks new data: text
-//   (bit 1 clear) goes to the display, page mode (bit 1 set; bit 3 = digital output) shows page byte 1 with the
-//   eight variable codes after it. The 4 input bytes answer with the acknowledge bit 7 = the toggle bit
-//   received, then 0 and the 12 digital inputs (none are wired on the stand-in, so all are off).
+// - Data exchange (no SAPs, 34 output bytes): output data other than the last are new (Textlink.net toggles
+//   bit 0 of the handshake, byte 0, for each text packet): text (bit 1 clear) goes to the display, page mode
+//   (bit 1 set; bit 3 = digital output) shows page byte 1 with the eight variable codes after it. The 4 input bytes
+//   answer with the acknowledge bit 7 = bit 0 received, then 0 and the 12 digital inputs (none are wired on
+//   the stand-in, so all are off).
 //   Before it is ready the slave answers data exchange with FC 3 (SAP not activated).
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using System.Text;
 
 namespace TA125
@@ -26,7 +28,7 @@ namespace TA125
         private byte[] parameters;   // Set_Prm data, null before
         private byte[] config;       // Chk_Cfg data, null before
         private byte master = 0xFF;
-        private int toggle;          // handshake toggle bit last taken
+        private byte[] output = new byte[0];   // output data last taken
 
         public ProfibusSide(Display display, byte address)
         {
@@ -96,10 +98,11 @@ namespace TA125
                 return new byte[0];
             }
             if (parameters == null || config == null || f.Length < 4) return Frame(sa, address, 0x03, null);
-            int bit = f[3] & 1;
-            if (bit != toggle)
+            byte[] received = new byte[f.Length - 3];
+            Array.Copy(f, 3, received, 0, received.Length);
+            if (!received.SequenceEqual(output))
             {
-                toggle = bit;
+                output = received;
                 if ((f[3] & 0x02) == 0)
                 {
                     StringBuilder text = new StringBuilder();
@@ -113,7 +116,7 @@ namespace TA125
                     display.Feed("\x1B[" + f[4] + "T");
                 }
             }
-            return Frame(sa, address, 0x08, null, new byte[] { (byte)(toggle << 7), 0, 0, 0 });   // DI1..DI12 off
+            return Frame(sa, address, 0x08, null, new byte[] { (byte)((f[3] & 1) << 7), 0, 0, 0 });   // DI1..DI12 off
         }
 
         // SD1 without data, SD2 with SAPs and/or data.
