@@ -93,6 +93,8 @@ namespace TextLink_V3.Model
         {
             lock(interfaceLock)
             {
+                // a master kept from other interface settings is dropped: connect with the current ones
+                if (!IsConnected && _modbusMaster != null) { _modbusMaster.Dispose(); _modbusMaster = null; }
                 if (_modbusMaster == null)
                 {
                     //Config UART
@@ -273,7 +275,7 @@ namespace TextLink_V3.Model
 
         public Boolean IpAndPortIsValid()
         {
-            var onlyDigits = Regex.Replace(_config.IpAddress, @"[0]+(\d+)", "$1");
+            var onlyDigits = Regex.Replace(_config.IpAddress, @"\b0+(\d+)", "$1");
             Boolean isIp = IPAddress.TryParse(onlyDigits, out IPAddress valuIp);
             Boolean isPort = Int16.TryParse(_config.Port, out Int16 valuPort);
             return (isIp && isPort);

@@ -366,7 +366,10 @@ namespace TextLink_V3.Presenters
             if (_modelEventsEnabled)
             {
                 _modelEventsEnabled = false;
-                _view.Invoke(new Action(() => {
+                // a worker (live display, transfer) raises this holding the interface lock, which the window may be
+                // waiting for: it doesn't wait for the window
+                Action<Delegate> invoke = _view.InvokeRequired ? (Action<Delegate>)(d => _view.BeginInvoke(d)) : d => _view.Invoke(d);
+                invoke(new Action(() => {
                     for (int number = 0; number < 8; number++)
                     {
                         _view.SetType(number, _model.GetVariableType(number));
