@@ -16,6 +16,7 @@ namespace ModbusLib.Tests
         public readonly int Port = FreePort();
         public readonly string Com = Path.Combine(Path.GetTempPath(), "ta125-" + Guid.NewGuid().ToString("N"), "COM4");
         private readonly Process process;
+        public string Output = "";   // what the stand-in printed
 
         public StandIn()
         {
@@ -23,8 +24,7 @@ namespace ModbusLib.Tests
             ManualResetEvent ready = new ManualResetEvent(false);
             process = new Process { StartInfo = new ProcessStartInfo("mono", "\"" + exe + "\" --tcp " + Port + " --com \"" + Com + "\" --type 2")
                 { UseShellExecute = false, RedirectStandardOutput = true, RedirectStandardError = true } };
-            string output = "";
-            DataReceivedEventHandler collect = (s, e) => { output += e.Data + "\n"; if (e.Data != null && e.Data.StartsWith("Serial side")) ready.Set(); };
+            DataReceivedEventHandler collect = (s, e) => { lock (process) Output += e.Data + "\n"; if (e.Data != null && e.Data.StartsWith("Serial side")) ready.Set(); };
             process.OutputDataReceived += collect;
             process.ErrorDataReceived += collect;
             process.Start();
@@ -33,17 +33,19 @@ namespace ModbusLib.Tests
             if (!ready.WaitOne(20000))
             {
                 Dispose();
-                Assert.Fail("stand-in did not start: " + output);
+                Assert.Fail("stand-in did not start: " + Output);
             }
         }
 
+        // below 32768: TextLink V3 takes the port as a short (TiInterfaceModel.IpAndPortIsValid)
         public static int FreePort()
         {
-            TcpListener listener = new TcpListener(IPAddress.Loopback, 0);
-            listener.Start();
-            int port = ((IPEndPoint)listener.LocalEndpoint).Port;
-            listener.Stop();
-            return port;
+            for (int port = new Random(Guid.NewGuid().GetHashCode()).Next(10000, 30000); ; port++)
+            {
+                TcpListener listener = new TcpListener(IPAddress.Loopback, port);
+                try { listener.Start(); listener.Stop(); return port; }
+                catch (SocketException) { }
+            }
         }
 
         public void Dispose()
