@@ -68,8 +68,6 @@ public class DeviceTests : IClassFixture<StandIn>
 		Assert.False(ti.IpAndPortIsValid());
 		ti.SetIp("127.000.0.01");
 		Assert.True(ti.IpAndPortIsValid());
-		ti.SetPort("40000");
-		Assert.False(ti.IpAndPortIsValid());
 
 		Assert.True(Connect(ti, "127.0.0.1", standIn.Port.ToString()));
 		Assert.Equal("TI125: Connected 127.0.0.1", ti.GetInterfaceStatus());

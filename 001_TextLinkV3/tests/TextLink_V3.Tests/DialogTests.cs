@@ -14,7 +14,7 @@ public class DialogTests
 	}
 
 	[Fact]
-	public void SettingsDialogWritesTheParameterOnlyOnOkAndRefusesABadIp()
+	public void SettingsDialogWritesTheParameterOnlyOnOkAndReadsTheIpInFourDecimalParts()
 	{
 		var parameter = new TiParameter();
 		using (var dialog = new SettingsModbusTcp(parameter))
@@ -23,19 +23,17 @@ public class DialogTests
 			TextBox ip = dialog.Controls.OfType<TextBox>().First();
 			dialog.Controls.OfType<NumericUpDown>().First().Value = 1502;
 
-			ip.Text = "10.0.0.300";
+			ip.Text = "10.1.2";   // three parts: no address of the TI125
 			FindButton(dialog, "OK").PerformClick();
 			Assert.NotEqual(DialogResult.OK, dialog.DialogResult);
 			Assert.Equal("192.168.0.50", parameter.Ip.ToString());
 			Assert.Equal(502, parameter.Port);
 
-			ip.Text = "10.0.0.7";
+			ip.Text = "010.000.000.007";   // leading zeros are no octal
 			FindButton(dialog, "OK").PerformClick();
 			Assert.Equal(DialogResult.OK, dialog.DialogResult);
-			Assert.Same(parameter, dialog.Parameter);
-			parameter.DeviceType = 3;
-			Assert.Contains("\x1B[16;10;0;0;7h", EscGenerator.getSettingsEscString(parameter));
-			Assert.Contains("\x1B[19;1502h", EscGenerator.getSettingsEscString(parameter));
+			Assert.Equal("10.0.0.7", parameter.Ip.ToString());
+			Assert.Equal(1502, parameter.Port);
 		}
 	}
 

@@ -1,6 +1,9 @@
+using System;
 using System.Collections.Generic;
 using System.Drawing;
+using System.IO;
 using System.Linq;
+using System.Reflection;
 using System.Windows.Forms;
 using TextLink_V3.Model;
 using TextLink_V3.Presenters;
@@ -60,15 +63,110 @@ public class MainWindowTests
 			All(rows[1]).OfType<CheckBox>().Single().Checked = true;
 			Assert.True(model.IsVariableUsed(1));
 			Assert.Equal(Start("[mHi \x1b[2;4;0;0V"), model.GetEscSequence());
-			editor.Select(7, 0);
-			presenter.RtbKeyDown(editor, new KeyEventArgs(Keys.Back));
-			Assert.False(model.IsVariableUsed(1));
-			Assert.False(rows[1].Used);
+			Assert.True(rows[1].Used);
 		}
 		finally
 		{
 			view.SetAskAtClose(false);
 			view.Dispose();
+		}
+	}
+
+	// A key pressed in the editor, as the window gets it: WM_KEYDOWN (KeyDown to the presenter, then the editor's
+	// own handling) and, for Backspace, its WM_CHAR
+	static void Press(Control editor, Keys key)
+	{
+		MethodInfo wndProc = typeof(Control).GetMethod("WndProc", BindingFlags.NonPublic | BindingFlags.Instance);
+		wndProc.Invoke(editor, new object[] { Message.Create(editor.Handle, 0x0100, (IntPtr)key, IntPtr.Zero) });
+		if (key == Keys.Back) { wndProc.Invoke(editor, new object[] { Message.Create(editor.Handle, 0x0102, (IntPtr)8, IntPtr.Zero) }); }
+		Application.DoEvents();
+	}
+
+	[Fact]
+	public void DeleteAndBackspaceRemoveAVariableOnlyWhereItStands()
+	{
+		var model = new MainModel();
+		var view = new MainView();
+		new MainPresenter(model, view);
+		view.Show();
+		try
+		{
+			TiRichTextBox editor = view.GetTiRichTextBox();
+			editor.SelectedText = "Hi ";
+			editor.Select(3, 0);
+			CheckBox row = All(All(view).OfType<GuiVariable>().ElementAt(1)).OfType<CheckBox>().Single();
+			row.Checked = true;
+			string variable = editor.Text.Substring(3);
+
+			editor.Select(2, 0);
+			Press(editor, Keys.Delete);   // the character at the cursor goes, not the variable after it
+			Assert.Equal("Hi" + variable, editor.Text);
+			Assert.True(model.IsVariableUsed(1));
+			editor.Select(2, 0);
+			Press(editor, Keys.Back);     // the character before the cursor goes
+			Assert.Equal("H" + variable, editor.Text);
+			Assert.True(model.IsVariableUsed(1));
+
+			editor.Select(1, 0);
+			Press(editor, Keys.Delete);   // the variable at the cursor goes
+			Assert.False(model.IsVariableUsed(1));
+			Assert.Equal("H", editor.Text);
+
+			editor.Select(1, 0);
+			row.Checked = true;
+			editor.Select(editor.TextLength, 0);
+			Press(editor, Keys.Back);     // the variable before the cursor goes
+			Assert.False(model.IsVariableUsed(1));
+			Assert.Equal("H", editor.Text);
+		}
+		finally
+		{
+			view.SetAskAtClose(false);
+			view.Dispose();
+		}
+	}
+
+	[Fact]
+	public void ClosingWithChangedPagesAsksToSaveAndNotAfterSave()
+	{
+		var model = new MainModel();
+		var view = new MainView();
+		new MainPresenter(model, view);
+		string file = Path.GetTempFileName();
+		int asked = 0;
+		// answers the question with Cancel, which keeps the window open
+		var answer = new Timer { Interval = 50 };
+		answer.Tick += (s, e) =>
+		{
+			foreach (Form form in Application.OpenForms.Cast<Form>().Where(f => f != view).ToArray())
+			{
+				asked++;
+				All(form).OfType<Button>().First(b => b.Text == "Cancel").PerformClick();
+			}
+		};
+		answer.Start();
+		view.Show();
+		try
+		{
+			view.GetTiRichTextBox().SelectedText = "Changed";
+			view.Close();
+			Assert.Equal(1, asked);
+			Assert.False(view.IsDisposed);
+
+			model.SetFilePath(file);
+			All(view).OfType<MenuStrip>().Single().Items.Cast<ToolStripMenuItem>().First(m => m.Text == "File")
+				.DropDownItems.Cast<ToolStripItem>().First(m => m.Text == "Save").PerformClick();
+			Application.DoEvents();
+			view.Close();
+			Assert.Equal(1, asked);
+			Assert.True(view.IsDisposed);
+		}
+		finally
+		{
+			answer.Dispose();
+			view.SetAskAtClose(false);
+			view.Dispose();
+			File.Delete(file);
 		}
 	}
 

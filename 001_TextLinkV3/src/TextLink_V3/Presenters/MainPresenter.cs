@@ -60,7 +60,7 @@ namespace TextLink_V3.Presenters
                     if (MVariable.IsVarChar(_rtb.SelectedText[0]))
                     {
                         _model.RemoveVariable(MVariable.GetIndexForChar(_rtb.SelectedText[0]));
-                        e.Handled = true;
+                        e.SuppressKeyPress = true;   // its character too, which would delete one more
                     }
                     else
                     {
@@ -73,11 +73,11 @@ namespace TextLink_V3.Presenters
             {
                 _selectionChangedEventEnabled = false;
 
-                if (_rtb.SelectionStart < _rtb.TextLength - 1)
+                if (_rtb.SelectionStart < _rtb.TextLength)
                 {
                     int start = _rtb.SelectionStart;
                     int length = _rtb.SelectionLength;
-                    _rtb.Select(_rtb.SelectionStart + 1, 1);
+                    _rtb.Select(_rtb.SelectionStart, 1);
 
                     if (MVariable.IsVarChar(_rtb.SelectedText[0]))
                     {

@@ -2,6 +2,7 @@ using System;
 using System.Drawing;
 using System.Net;
 using System.Net.Sockets;
+using System.Text.RegularExpressions;
 using System.Windows.Forms;
 using TextLink_V3.Model;
 using TextLink_V3.View.GuiElements;
@@ -101,11 +102,13 @@ namespace TextLink_V3.View
 			return combo.SelectedIndex < 0 ? oldValue : combo.SelectedIndex;
 		}
 
-		// An IPv4 address, or null (and the field marked) when the text is none
+		// An IPv4 address of four parts, leading zeros stripped as InterfaceConfig does, or null (and the field
+		// marked) when the text is none
 		protected static IPAddress ParseIp(TextBox text)
 		{
-			IPAddress ip;
-			bool valid = IPAddress.TryParse(text.Text.Trim(), out ip) && ip.AddressFamily == AddressFamily.InterNetwork;
+			IPAddress ip = null;
+			string digits = Regex.Replace(text.Text.Trim(), "\\b0+(\\d+)", "$1");
+			bool valid = digits.Split('.').Length == 4 && IPAddress.TryParse(digits, out ip) && ip.AddressFamily == AddressFamily.InterNetwork;
 			text.BackColor = valid ? SystemColors.Window : Color.LightPink;
 			return valid ? ip : null;
 		}
