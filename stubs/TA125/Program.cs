@@ -1,13 +1,17 @@
 // TA125 stand-in: a plain stand-in program for the TA125 text display and its TI125 interface, for running the
 // programs and tests without the device. Modbus TCP on 127.0.0.1, and a serial side on a pseudo-terminal (made
-// with socat) linked as DIR/COMn, in the bus protocol chosen on the command line.
-//   mono TA125.exe [--tcp PORT] [--com DIR/COMn] [--protocol modbus|stx|profibus] [--address N] [--type T]
+// with socat) linked as DIR/COMn, in the bus protocol chosen on the command line. With --usb it presents itself,
+// as the TI125 does, as a USB device: DIR/COMn.pnp says what a PnP entity of it holds (the WMI stand-in in
+// stubs/System.Management lists it) until the stand-in ends.
+//   mono TA125.exe [--tcp PORT] [--com DIR/COMn [--usb]] [--protocol modbus|stx|profibus] [--address N] [--type T]
 using System;
 using System.Diagnostics;
 using System.IO;
 using System.Net;
 using System.Net.Sockets;
 using System.Threading;
+using Mono.Unix;
+using Mono.Unix.Native;
 
 namespace TA125
 {
@@ -18,10 +22,12 @@ namespace TA125
             int tcpPort = 0, type = 3;
             byte address = 1;
             string com = null, protocol = "modbus";
-            for (int i = 0; i + 1 < args.Length; i += 2)
+            bool usb = false;
+            for (int i = 0; i < args.Length; i += 2)
             {
                 switch (args[i])
                 {
+                    case "--usb": usb = true; i--; break;
                     case "--tcp": tcpPort = int.Parse(args[i + 1]); break;
                     case "--com": com = args[i + 1]; break;
                     case "--protocol": protocol = args[i + 1]; break;
@@ -53,9 +59,23 @@ namespace TA125
             if (com != null)
             {
                 ServeSerial(com, protocol, side);
+                if (usb) AnnounceUsb(com);
             }
             Thread.Sleep(Timeout.Infinite);
             return 0;
+        }
+
+        // The TI125's USB identity (VID 0x03EB, PID 0x5FFF), one instance a process, and its name, as WMI's
+        // Win32_PnPEntity holds them; the file goes when the stand-in is ended (Ctrl+C or kill).
+        private static void AnnounceUsb(string link)
+        {
+            string file = Path.GetFullPath(link) + ".pnp";
+            File.WriteAllLines(file + ".new", new[] { "DeviceID=USB\\VID_03EB&PID_5FFF\\" + Process.GetCurrentProcess().Id, "Name=TI125" });
+            File.Delete(file);   // left by a stand-in that was killed hard
+            File.Move(file + ".new", file);   // whole when it appears
+            Console.WriteLine("USB: TI125 announced in " + file);
+            UnixSignal[] ends = { new UnixSignal(Signum.SIGINT), new UnixSignal(Signum.SIGTERM) };
+            Start(() => { UnixSignal.WaitAny(ends); File.Delete(file); Environment.Exit(0); });
         }
 
         private static void Start(ThreadStart work)

@@ -1,4 +1,5 @@
-/* TA125 stand-in: the modem-control lines of its pseudo-terminal, preloaded (LD_PRELOAD) into the tests.
+/* TA125 stand-in: the modem-control lines of its pseudo-terminal, preloaded (LD_PRELOAD) into the tests and into
+ * TextLink V3 (ptyioctl.targets builds it beside them).
  * Mono 6.8's SerialPort.Open sets DTR and RTS (ioctl TIOCMGET/TIOCMSET) and accepts a pseudo-terminal only
  * when the kernel answers EINVAL; kernels since 5.13 answer ENOTTY, so the port can't be opened. Here a
  * pseudo-terminal answers those calls as a port whose lines are all off; every other call goes to libc. */

@@ -10,21 +10,32 @@ using Xunit;
 
 namespace ModbusLib.Tests
 {
-    // Starts the TA125 stand-in (TI125 type 2) on a free port of 127.0.0.1 and on a pseudo-terminal; kills it at the end.
+    // Starts the TA125 stand-in (TI125 type 2) on a free port of 127.0.0.1 and on a pseudo-terminal; ends it at the end.
     public sealed class StandIn : IDisposable
     {
         public readonly int Port = FreePort();
-        public readonly string Com = Path.Combine(Path.GetTempPath(), "ta125-" + Guid.NewGuid().ToString("N"), "COM4");
+        public readonly string Com;
         private readonly Process process;
         public string Output = "";   // what the stand-in printed
 
-        public StandIn()
+        public StandIn() : this(Path.Combine(Path.GetTempPath(), "ta125-" + Guid.NewGuid().ToString("N"), "COM4"), "", "Serial side")
         {
+        }
+
+        // The stand-in presenting itself on USB, its TI125 announced beside com (TextLink V3's WMI stand-in lists it)
+        public static StandIn OnUsb(string com)
+        {
+            return new StandIn(com, " --usb", "USB:");
+        }
+
+        private StandIn(string com, string options, string readyLine)
+        {
+            Com = com;
             string exe = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TA125.exe");
             ManualResetEvent ready = new ManualResetEvent(false);
-            process = new Process { StartInfo = new ProcessStartInfo("mono", "\"" + exe + "\" --tcp " + Port + " --com \"" + Com + "\" --type 2")
+            process = new Process { StartInfo = new ProcessStartInfo("mono", "\"" + exe + "\" --tcp " + Port + " --com \"" + Com + "\" --type 2" + options)
                 { UseShellExecute = false, RedirectStandardOutput = true, RedirectStandardError = true } };
-            DataReceivedEventHandler collect = (s, e) => { lock (process) Output += e.Data + "\n"; if (e.Data != null && e.Data.StartsWith("Serial side")) ready.Set(); };
+            DataReceivedEventHandler collect = (s, e) => { lock (process) Output += e.Data + "\n"; if (e.Data != null && e.Data.StartsWith(readyLine)) ready.Set(); };
             process.OutputDataReceived += collect;
             process.ErrorDataReceived += collect;
             process.Start();
@@ -50,7 +61,13 @@ namespace ModbusLib.Tests
 
         public void Dispose()
         {
-            try { process.Kill(); process.WaitForExit(5000); } catch (InvalidOperationException) { }
+            try
+            {
+                // as Ctrl+C or kill would end it (the stand-in takes its USB announcement away)
+                Process.Start("kill", process.Id.ToString()).WaitForExit();
+                if (!process.WaitForExit(5000)) { process.Kill(); }
+            }
+            catch (InvalidOperationException) { }
         }
     }
 

@@ -1,4 +1,6 @@
+using System;
 using System.Diagnostics;
+using System.IO;
 using System.Threading;
 using System.Windows.Forms;
 using ModbusLib.Tests;
@@ -43,12 +45,19 @@ public class DeviceTests : IClassFixture<StandIn>
 
 	// Where the stand-in printed the text (after from), waiting for it a bounded time; the window's thread
 	// (here the test's) takes the transfer's progress and end
-	int Printed(string text, int from = 0)
+	int Printed(string text, int from = 0) { return Printed(standIn, text, from); }
+
+	static int Printed(StandIn device, string text, int from = 0)
+	{
+		Until(() => device.Output.IndexOf(text, from) >= 0);
+		Assert.Contains(text, device.Output.Substring(from));
+		return device.Output.IndexOf(text, from);
+	}
+
+	static void Until(Func<bool> condition)
 	{
 		var watch = Stopwatch.StartNew();
-		while (standIn.Output.IndexOf(text, from) < 0 && watch.ElapsedMilliseconds < 10000) { Application.DoEvents(); Thread.Sleep(20); }
-		Assert.Contains(text, standIn.Output.Substring(from));
-		return standIn.Output.IndexOf(text, from);
+		while (!condition() && watch.ElapsedMilliseconds < 10000) { Application.DoEvents(); Thread.Sleep(20); }
 	}
 
 	static void Finished(TiInterfaceModel ti)
@@ -159,5 +168,42 @@ public class DeviceTests : IClassFixture<StandIn>
 		Printed("|Recall me", Printed("TA125 received: <ESC>[1T"));
 		ti.ReadPageModeRegister40001(out ushort register);
 		Assert.Equal(0x0080, register);
+	}
+
+	// USB, the default interface: the TI125 is looked up through WMI in the program's working folder, where the
+	// stand-in announces itself beside its COM port. A folder of its own, with the program's fonts: the other
+	// tests' models watch theirs.
+	[Fact]
+	public void UsbConnectsToTheAttachedTi125AndFollowsItsComingAndGoing()
+	{
+		string folder = Path.Combine(Path.GetTempPath(), "ta125-usb-" + Guid.NewGuid().ToString("N"));
+		Directory.CreateDirectory(Path.Combine(folder, "resources"));
+		foreach (string font in Directory.GetFiles(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "resources")))
+			File.Copy(font, Path.Combine(folder, "resources", Path.GetFileName(font)));
+		string workingFolder = Directory.GetCurrentDirectory();
+		Directory.SetCurrentDirectory(folder);
+		StandIn usb = StandIn.OnUsb(Path.Combine(folder, "COM5"));
+		try
+		{
+			var model = new MainModel();
+			model.ActivePageNumber = 1;
+			var ti = model.TiInterface;
+			Assert.Equal("TI125: Connected COM5", ti.GetInterfaceStatus());
+			Type(model, "Over USB");
+			Printed(usb, "TA125 received: <ESC>[2J<ESC>[H<ESC>[mOver USB");
+
+			usb.Dispose();
+			Until(() => !ti.IsConnected);
+			Assert.Equal("TI125: Not Connected", ti.GetInterfaceStatus());
+
+			usb = StandIn.OnUsb(Path.Combine(folder, "COM6"));
+			Until(() => ti.IsConnected);
+			Assert.Equal("TI125: Connected COM6", ti.GetInterfaceStatus());
+		}
+		finally
+		{
+			usb.Dispose();
+			Directory.SetCurrentDirectory(workingFolder);
+		}
 	}
 }

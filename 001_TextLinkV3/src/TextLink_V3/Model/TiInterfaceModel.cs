@@ -249,6 +249,8 @@ namespace TextLink_V3.Model
             {
                 _config.UsbIsActive = value;
                 SetConnected(false);
+                // USB chosen: connect to the TI125 attached now, as when it comes
+                if (value) { _config.ComPort = ""; TiAttachedDetached(this, EventArgs.Empty); }
                 ChangedEvent();
             }
         }
