@@ -292,13 +292,10 @@ Public Class SBasisDiag
         ' 7 data bits are index 0 and 8 are index 1. SerialSettings_translater adds the offset
         ' back.
         ListBoxDataBits.TopIndex = dBits - 7
-        If Parity = "N" Then
-            ListBoxParity.TopIndex = 0
-        Else
-            ListBoxParity.TopIndex = 1
-        End If
+        ListBoxParity.TopIndex = InStr("NEO", Parity) - 1
         ZW_Busprotokoll = TL_Mainform.Global_Busprotokoll
         CB_SaveModbus.Checked = TL_Mainform.Zusaetzicher_Modbus_CommEvent_Check
+        TBBusAdresse.Text = TL_Mainform.Global_BusAdresse
 
 
     End Sub
@@ -329,11 +326,7 @@ Public Class SBasisDiag
         Testsettings = Testsettings & "," & CStr(300 * Math.Pow(2, ListBoxBaud.TopIndex))
         Testsettings = Testsettings & "," & CStr(ListBoxDataBits.TopIndex + 7)
 
-        If ListBoxParity.TopIndex = 0 Then
-            Testsettings = Testsettings & ",N"
-        Else
-            Testsettings = Testsettings & ",E"
-        End If
+        Testsettings = Testsettings & "," & Mid("NEO", ListBoxParity.TopIndex + 1, 1)
         Testsettings = Testsettings & "," & CStr(ListBoxStop.TopIndex + 1)
         ' This trailing field gives the loader the comma it reads the stop bits up to.
         Testsettings = Testsettings & "," & CStr(512)
@@ -347,9 +340,9 @@ Public Class SBasisDiag
 
 
     Private Sub ListBoxPort_SelectedIndexChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles ListBoxPort.SelectedIndexChanged
-        ' Puts the chosen port number in front of the saved settings from their second character
-        ' on. Index 2 with "1,9600,8,N,1,512" gives "3,9600,8,N,1,512".
-        SetPort((ListBoxPort.TopIndex + 1).ToString & Mid(TL_Mainform.ComPort_Settings, 2, 20))
+        ' Puts the chosen port number in place of the saved settings' first field (up to the first
+        ' comma). Index 2 with "10,9600,8,N,1,512" gives "3,9600,8,N,1,512".
+        SetPort((ListBoxPort.TopIndex + 1).ToString & Mid(TL_Mainform.ComPort_Settings, InStr(TL_Mainform.ComPort_Settings, ",")))
     End Sub
 
     Private Sub Button_testPort_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button_testPort.Click
@@ -480,7 +473,7 @@ Public Class SBasisDiag
         End If
 
         TL_Mainform.ComPort_Settings = PortSettings
-        lbCCommAntwort.Text = "Port " & Mid$(PortSettings, 1, 1) & " OK"
+        lbCCommAntwort.Text = "Port " & Mid$(PortSettings, 1, InStr(PortSettings, ",") - 1) & " OK"
         ClosePort()
         Return (True)
     End Function

@@ -53,6 +53,7 @@ Partial Class SBasisDiag
         'ListBoxParity
         '
         Me.ListBoxParity.IntegralHeight = False
+        Me.ListBoxParity.ItemHeight = 12
         Me.ListBoxParity.Items.AddRange(New Object() {"none", "even", "odd"})
         Me.ListBoxParity.Location = New System.Drawing.Point(160, 120)
         Me.ListBoxParity.Name = "ListBoxParity"
@@ -71,6 +72,7 @@ Partial Class SBasisDiag
         'ListBoxStop
         '
         Me.ListBoxStop.IntegralHeight = False
+        Me.ListBoxStop.ItemHeight = 12
         Me.ListBoxStop.Items.AddRange(New Object() {"1bit", "2bit"})
         Me.ListBoxStop.Location = New System.Drawing.Point(160, 144)
         Me.ListBoxStop.Name = "ListBoxStop"
@@ -89,6 +91,7 @@ Partial Class SBasisDiag
         'ListBoxBaud
         '
         Me.ListBoxBaud.IntegralHeight = False
+        Me.ListBoxBaud.ItemHeight = 12
         Me.ListBoxBaud.Items.AddRange(New Object() {"300", "600", "1200", "2400", "4800", "9600", "19200", "38400"})
         Me.ListBoxBaud.Location = New System.Drawing.Point(160, 72)
         Me.ListBoxBaud.Name = "ListBoxBaud"
@@ -107,6 +110,7 @@ Partial Class SBasisDiag
         'ListBoxDataBits
         '
         Me.ListBoxDataBits.IntegralHeight = False
+        Me.ListBoxDataBits.ItemHeight = 12
         Me.ListBoxDataBits.Items.AddRange(New Object() {"7bit", "8bit"})
         Me.ListBoxDataBits.Location = New System.Drawing.Point(160, 96)
         Me.ListBoxDataBits.Name = "ListBoxDataBits"
@@ -150,6 +154,7 @@ Partial Class SBasisDiag
         'ListBoxPort
         '
         Me.ListBoxPort.IntegralHeight = False
+        Me.ListBoxPort.ItemHeight = 12
         Me.ListBoxPort.Items.AddRange(New Object() {"1", "2", "3", "4", "5", "6", "7", "8", "9", "10", "11", "12"})
         Me.ListBoxPort.Location = New System.Drawing.Point(160, 32)
         Me.ListBoxPort.Name = "ListBoxPort"
@@ -175,6 +180,7 @@ Partial Class SBasisDiag
         '
         'ListBox_Busprotocol
         '
+        Me.ListBox_Busprotocol.ItemHeight = 13
         Me.ListBox_Busprotocol.Items.AddRange(New Object() {"STX/ETX", "Modbus", "Profibus"})
         Me.ListBox_Busprotocol.Location = New System.Drawing.Point(200, 24)
         Me.ListBox_Busprotocol.Name = "ListBox_Busprotocol"

@@ -656,6 +656,7 @@ Partial Class TL_Mainform
         '
         'LB_DO
         '
+        Me.LB_DO.ItemHeight = 13
         Me.LB_DO.Items.AddRange(New Object() {"open", "closed"})
         Me.LB_DO.Location = New System.Drawing.Point(104, 56)
         Me.LB_DO.Name = "LB_DO"

@@ -161,6 +161,52 @@ Public Class SerialTests
         End Using
     End Sub
 
+    ' Turns the mouse wheel over a one-line list to its end and clicks the item it then shows: its last entry.
+    Private Shared Sub ChooseLast(list As ListBox)
+        For Each e As MouseEventArgs In Enumerable.Repeat(New MouseEventArgs(MouseButtons.None, 0, 5, 5, -120), list.Items.Count)
+            Call0(list, "OnMouseWheel", e)
+        Next
+        Dim click As New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)
+        Call0(list, "OnMouseDown", click)
+        Call0(list, "OnMouseUp", click)
+    End Sub
+
+    <Fact>
+    Public Sub Settings_ChosenAndTakenWithOkOnThePortTab_AreKeptBetweenStarts()
+        Dim saved As String(,) = GetAllSettings("TL_Mainform", "Settings")
+        Using standIn As New StandIn(Nothing, 0), user As New User()
+            File.Create("COM12").Close()   ' port 12 for the kernel32 stand-in
+            Try
+                Using form As TL_Mainform = ShowMainform(), dialog As New SBasisDiag()
+                    dialog.Show()
+                    dialog.TabControl1.SelectedTab = dialog.TabPage2
+                    ChooseLast(dialog.ListBox_Busprotocol)
+                    dialog.TabControl1.SelectedTab = dialog.TabPage1
+                    ChooseLast(dialog.ListBoxParity)
+                    ChooseLast(dialog.ListBoxPort)
+                    dialog.ButtonOK.PerformClick()
+                    form.Close()
+                End Using
+                Using form As New TL_Mainform(), dialog As New SBasisDiag()
+                    form.Show()
+                    dialog.Show()
+                    Assert.Equal({"Profibus DP : 9600", "odd", "12", CStr(Address)}, {form.StatusBar_main.Panels(3).Text,
+                        dialog.ListBoxParity.Items(dialog.ListBoxParity.TopIndex), dialog.ListBoxPort.Items(dialog.ListBoxPort.TopIndex), dialog.TBBusAdresse.Text})
+                    dialog.Button_testPort.PerformClick()
+                    Assert.Equal("Port 12 OK", dialog.lbCCommAntwort.Text)
+                    dialog.TabControl1.SelectedTab = dialog.TabPage2
+                    Assert.Equal("Profibus", dialog.ListBox_Busprotocol.Items(dialog.ListBox_Busprotocol.TopIndex))
+                End Using
+            Finally
+                If GetAllSettings("TL_Mainform", "Settings") IsNot Nothing Then DeleteSetting("TL_Mainform")
+                For i As Integer = 0 To If(saved Is Nothing, -1, saved.GetUpperBound(0))
+                    SaveSetting("TL_Mainform", "Settings", saved(i, 0), saved(i, 1))
+                Next
+            End Try
+            Assert.Empty(user.Messages)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub NoPort_TestAndCheckConnection_ReportNoConnection()
         Using standIn As New StandIn(Nothing, 0), user As New User(), form As TL_Mainform = ShowMainform(), dialog As New SBasisDiag()
