@@ -6,8 +6,8 @@
 // - Data exchange (no SAPs, 34 output bytes): output data other than the last are new (Textlink.net toggles
 //   bit 0 of the handshake, byte 0, for each text packet): text (bit 1 clear) goes to the display, page mode
 //   (bit 1 set; bit 3 = digital output) shows page byte 1 with the eight variable codes after it. The 4 input bytes
-//   answer with the acknowledge bit 7 = bit 0 received, then 0 and the 12 digital inputs (none are wired on
-//   the stand-in, so all are off).
+//   answer with the acknowledge bit 7 = bit 0 received, then DI1..DI8 (the "DI:" label) and the word of the 12
+//   digital inputs, DI1 = bit 0 (the DI buttons), as Textlink.net reads them; the inputs come from --di.
 //   Before it is ready the slave answers data exchange with FC 3 (SAP not activated).
 using System;
 using System.Collections.Generic;
@@ -29,6 +29,7 @@ namespace TA125
         private byte[] config;       // Chk_Cfg data, null before
         private byte master = 0xFF;
         private byte[] output = new byte[0];   // output data last taken
+        public static int Inputs;   // DI1..DI12 as bits 0..11
 
         public ProfibusSide(Display display, byte address)
         {
@@ -116,7 +117,7 @@ namespace TA125
                     display.Feed("\x1B[" + f[4] + "T");
                 }
             }
-            return Frame(sa, address, 0x08, null, new byte[] { (byte)((f[3] & 1) << 7), 0, 0, 0 });   // DI1..DI12 off
+            return Frame(sa, address, 0x08, null, new byte[] { (byte)((f[3] & 1) << 7), (byte)Inputs, (byte)(Inputs >> 8), (byte)Inputs });
         }
 
         // SD1 without data, SD2 with SAPs and/or data.

@@ -1,7 +1,7 @@
 // TA125 stand-in: a plain stand-in program for the TA125 text display and its TI125 interface, for running the
 // programs and tests without the device. Modbus TCP on 127.0.0.1, and a serial side on a pseudo-terminal (made
 // with socat) linked as DIR/COMn, in the bus protocol chosen on the command line.
-//   mono TA125.exe [--tcp PORT] [--com DIR/COMn] [--protocol modbus|stx|profibus] [--address N] [--type T]
+//   mono TA125.exe [--tcp PORT] [--com DIR/COMn] [--protocol modbus|stx|profibus] [--address N] [--type T] [--di HEX]
 using System;
 using System.Diagnostics;
 using System.IO;
@@ -27,6 +27,7 @@ namespace TA125
                     case "--protocol": protocol = args[i + 1]; break;
                     case "--address": address = byte.Parse(args[i + 1]); break;
                     case "--type": type = int.Parse(args[i + 1]); break;
+                    case "--di": ProfibusSide.Inputs = Convert.ToInt32(args[i + 1], 16); break;
                     default: Console.WriteLine("unknown option " + args[i]); return 2;
                 }
             }

@@ -18,7 +18,7 @@ Public Class SerialTests
         Private ReadOnly process As Process
         Private ReadOnly log As New StringBuilder()
 
-        Public Sub New(protocol As String, busprotocol As Short)
+        Public Sub New(protocol As String, busprotocol As Short, Optional options As String = "")
             Environment.CurrentDirectory = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "ta125-" & Guid.NewGuid().ToString("N"))).FullName
             Dim link As String = Path.Combine(Environment.CurrentDirectory, "COM7")
             work = Environment.CurrentDirectory
@@ -27,7 +27,7 @@ Public Class SerialTests
             TL_Mainform.Global_BusAdresse = Address
             If protocol Is Nothing Then Exit Sub
             Dim exe As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TA125.exe")
-            process = New Process With {.StartInfo = New ProcessStartInfo("mono", """" & exe & """ --com """ & link & """ --protocol " & protocol & " --address " & Address) With
+            process = New Process With {.StartInfo = New ProcessStartInfo("mono", """" & exe & """ --com """ & link & """ --protocol " & protocol & " --address " & Address & options) With
                 {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}}
             AddHandler process.OutputDataReceived, AddressOf Collect
             AddHandler process.ErrorDataReceived, AddressOf Collect
@@ -158,6 +158,22 @@ Public Class SerialTests
             Assert.Equal({"Are you sure to erase all Pages on TA125?"}, user.Messages)
             Assert.True(standIn.WaitFor("TA125 page 1 erased"), standIn.Output)
             Assert.DoesNotContain("TA125 page 255 erased", standIn.Output)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Profibus_CheckConnectionInitsAndGoesOnline_ShowsTheDigitalInputs()
+        Using standIn As New StandIn("profibus", 2, " --di 0x0A5"), user As New User(), form As TL_Mainform = ShowMainform()
+            form.MenuItem_CheckConnection.PerformClick()
+            Dim until As Date = Now.AddSeconds(10)
+            While form.StatusBar_main.Panels(1).Text <> "Accomplished" AndAlso Now < until
+                Application.DoEvents()
+            End While
+            Assert.Equal("DI:165", form.Label_DI.Text)
+            Assert.Equal("101001010000", String.Concat(form.TB_DI.Buttons.Cast(Of ToolBarButton).Select(Function(b) If(b.Pushed, "1", "0"))))
+            Assert.Equal(2, user.Messages.Count)
+            Assert.EndsWith("Try to Init the slave?", user.Messages(0))
+            Assert.Equal("Slave ready", user.Messages(1))
         End Using
     End Sub
 
