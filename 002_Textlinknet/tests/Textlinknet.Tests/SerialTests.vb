@@ -162,6 +162,18 @@ Public Class SerialTests
     End Sub
 
     <Fact>
+    Public Sub Modbus_ShowAndClearDisplay_ReachTheTa125()
+        Using standIn As New StandIn("modbus", 1), user As New User(), form As TL_Mainform = ShowMainform()
+            form.TextBoxPage.Text = "Hello TA125"
+            form.CB_show.PerformClick()
+            Assert.True(standIn.WaitFor("TA125 received: <ESC>[2J<ESC>[H<ESC>[0mHello TA125" & vbLf), standIn.Output)
+            form.CB_Clear.PerformClick()
+            Assert.True(standIn.WaitFor("TA125 received: <ESC>[2J<ESC>[H<ESC>[0m" & vbLf), standIn.Output)
+            Assert.Empty(user.Messages)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Profibus_CheckConnectionInitsAndGoesOnline_ShowsTheDigitalInputs()
         Using standIn As New StandIn("profibus", 2, " --di 0x0A5"), user As New User(), form As TL_Mainform = ShowMainform()
             form.MenuItem_CheckConnection.PerformClick()
