@@ -4,6 +4,7 @@
 // as the TI125 does, as a USB device: DIR/COMn.pnp says what a PnP entity of it holds (the WMI stand-in in
 // stubs/System.Management lists it) until the stand-in ends.
 //   mono TA125.exe [--tcp PORT] [--com DIR/COMn [--usb]] [--protocol modbus|stx|profibus] [--address N] [--type T]
+//                  [--di HEX]
 using System;
 using System.Diagnostics;
 using System.IO;
@@ -33,6 +34,7 @@ namespace TA125
                     case "--protocol": protocol = args[i + 1]; break;
                     case "--address": address = byte.Parse(args[i + 1]); break;
                     case "--type": type = int.Parse(args[i + 1]); break;
+                    case "--di": ProfibusSide.Inputs = Convert.ToInt32(args[i + 1], 16); break;
                     default: Console.WriteLine("unknown option " + args[i]); return 2;
                 }
             }

@@ -18,7 +18,7 @@ Public Class SerialTests
         Private ReadOnly process As Process
         Private ReadOnly log As New StringBuilder()
 
-        Public Sub New(protocol As String, busprotocol As Short)
+        Public Sub New(protocol As String, busprotocol As Short, Optional options As String = "")
             Environment.CurrentDirectory = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "ta125-" & Guid.NewGuid().ToString("N"))).FullName
             Dim link As String = Path.Combine(Environment.CurrentDirectory, "COM7")
             work = Environment.CurrentDirectory
@@ -27,7 +27,7 @@ Public Class SerialTests
             TL_Mainform.Global_BusAdresse = Address
             If protocol Is Nothing Then Exit Sub
             Dim exe As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TA125.exe")
-            process = New Process With {.StartInfo = New ProcessStartInfo("mono", """" & exe & """ --com """ & link & """ --protocol " & protocol & " --address " & Address) With
+            process = New Process With {.StartInfo = New ProcessStartInfo("mono", """" & exe & """ --com """ & link & """ --protocol " & protocol & " --address " & Address & options) With
                 {.UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True}}
             AddHandler process.OutputDataReceived, AddressOf Collect
             AddHandler process.ErrorDataReceived, AddressOf Collect
@@ -158,6 +158,80 @@ Public Class SerialTests
             Assert.Equal({"Are you sure to erase all Pages on TA125?"}, user.Messages)
             Assert.True(standIn.WaitFor("TA125 page 1 erased"), standIn.Output)
             Assert.DoesNotContain("TA125 page 255 erased", standIn.Output)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Modbus_ShowAndClearDisplay_ReachTheTa125()
+        Using standIn As New StandIn("modbus", 1), user As New User(), form As TL_Mainform = ShowMainform()
+            form.TextBoxPage.Text = "Hello TA125"
+            form.CB_show.PerformClick()
+            Assert.True(standIn.WaitFor("TA125 received: <ESC>[2J<ESC>[H<ESC>[0mHello TA125" & vbLf), standIn.Output)
+            form.CB_Clear.PerformClick()
+            Assert.True(standIn.WaitFor("TA125 received: <ESC>[2J<ESC>[H<ESC>[0m" & vbLf), standIn.Output)
+            Assert.Empty(user.Messages)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Profibus_CheckConnectionInitsAndGoesOnline_ShowsTheDigitalInputs()
+        Using standIn As New StandIn("profibus", 2, " --di 0x0A5"), user As New User(), form As TL_Mainform = ShowMainform()
+            form.MenuItem_CheckConnection.PerformClick()
+            Dim until As Date = Now.AddSeconds(10)
+            While form.StatusBar_main.Panels(1).Text <> "Accomplished" AndAlso Now < until
+                Application.DoEvents()
+            End While
+            Assert.Equal("DI:165", form.Label_DI.Text)
+            Assert.Equal("101001010000", String.Concat(form.TB_DI.Buttons.Cast(Of ToolBarButton).Select(Function(b) If(b.Pushed, "1", "0"))))
+            Assert.Equal(2, user.Messages.Count)
+            Assert.EndsWith("Try to Init the slave?", user.Messages(0))
+            Assert.Equal("Slave ready", user.Messages(1))
+        End Using
+    End Sub
+
+    ' Turns the mouse wheel over a one-line list to its end and clicks the item it then shows: its last entry.
+    Private Shared Sub ChooseLast(list As ListBox)
+        For Each e As MouseEventArgs In Enumerable.Repeat(New MouseEventArgs(MouseButtons.None, 0, 5, 5, -120), list.Items.Count)
+            Call0(list, "OnMouseWheel", e)
+        Next
+        Dim click As New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)
+        Call0(list, "OnMouseDown", click)
+        Call0(list, "OnMouseUp", click)
+    End Sub
+
+    <Fact>
+    Public Sub Settings_ChosenAndTakenWithOkOnThePortTab_AreKeptBetweenStarts()
+        Dim saved As String(,) = GetAllSettings("TL_Mainform", "Settings")
+        Using standIn As New StandIn(Nothing, 0), user As New User()
+            File.Create("COM12").Close()   ' port 12 for the kernel32 stand-in
+            Try
+                Using form As TL_Mainform = ShowMainform(), dialog As New SBasisDiag()
+                    dialog.Show()
+                    dialog.TabControl1.SelectedTab = dialog.TabPage2
+                    ChooseLast(dialog.ListBox_Busprotocol)
+                    dialog.TabControl1.SelectedTab = dialog.TabPage1
+                    ChooseLast(dialog.ListBoxParity)
+                    ChooseLast(dialog.ListBoxPort)
+                    dialog.ButtonOK.PerformClick()
+                    form.Close()
+                End Using
+                Using form As New TL_Mainform(), dialog As New SBasisDiag()
+                    form.Show()
+                    dialog.Show()
+                    Assert.Equal({"Profibus DP : 9600", "odd", "12", CStr(Address)}, {form.StatusBar_main.Panels(3).Text,
+                        dialog.ListBoxParity.Items(dialog.ListBoxParity.TopIndex), dialog.ListBoxPort.Items(dialog.ListBoxPort.TopIndex), dialog.TBBusAdresse.Text})
+                    dialog.Button_testPort.PerformClick()
+                    Assert.Equal("Port 12 OK", dialog.lbCCommAntwort.Text)
+                    dialog.TabControl1.SelectedTab = dialog.TabPage2
+                    Assert.Equal("Profibus", dialog.ListBox_Busprotocol.Items(dialog.ListBox_Busprotocol.TopIndex))
+                End Using
+            Finally
+                If GetAllSettings("TL_Mainform", "Settings") IsNot Nothing Then DeleteSetting("TL_Mainform")
+                For i As Integer = 0 To If(saved Is Nothing, -1, saved.GetUpperBound(0))
+                    SaveSetting("TL_Mainform", "Settings", saved(i, 0), saved(i, 1))
+                Next
+            End Try
+            Assert.Empty(user.Messages)
         End Using
     End Sub
 
