@@ -86,7 +86,7 @@ Public Class VariFormTests
     <InlineData(6, "65536", False, "0", "")>
     <InlineData(7, "4294967295", True, "4294967295", "255 255 255 255")>
     <InlineData(7, "4294967296", False, "0", "")>
-    <InlineData(8, "12", True, "12", "65 64 0 0")>
+    <InlineData(8, "12.5", True, "12,5", "65 72 0 0")>
     <InlineData(8, "z", False, "", "")>
     <InlineData(9, "12:30:00", True, "12:30:00", "2 174 165 64")>
     <InlineData(9, "1230", False, "hh-mm-ss", "")>
