@@ -379,7 +379,7 @@ Public Class TL_Mainform
             Dim PosBeiStart As Integer
             Dim i As Integer  'Zeilenzähler Text
             Dim sonderzeichen_in_zeile As Integer
-            PosBeiStart = Me.TextBoxPage.SelectionStart
+            PosBeiStart = Len(Replace(Replace(Mid(Me.TextBoxPage.Text, 1, Me.TextBoxPage.SelectionStart), vbCrLf, vbLf), vbLf, vbCrLf)) 'Stelle im Text mit CR LF (Enter gibt unter Mono nur LF)
             Dim strTextZeilen() As String = Me.TextBoxPage.Lines
 
             For i = 0 To strTextZeilen.GetUpperBound(0)
@@ -421,9 +421,9 @@ Public Class TL_Mainform
                         End Select
                 End Select
             Next i
-            Me.TextBoxPage.Lines = strTextZeilen
+            Me.TextBoxPage.Text = String.Join(vbCrLf, strTextZeilen)
             SchleifeFehler = False
-            Me.TextBoxPage.SelectionStart = PosBeiStart
+            Me.TextBoxPage.Select(PosBeiStart, 0)
         End If
     End Sub
     Private Sub Vorschau_erstellen()
@@ -460,7 +460,7 @@ Public Class TL_Mainform
                         End If
                         inc(Index)
                     End If
-                Case LF
+                Case CR
                 Case Code_DC
                 Case Code_DO
 

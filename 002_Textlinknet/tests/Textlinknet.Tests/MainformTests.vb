@@ -47,6 +47,13 @@ Public Module Ui
         If err IsNot Nothing Then Throw New Exception("in dialog", err)
     End Sub
 
+    ''' <summary>Types text into box key by key as the keyboard does (vbCr: Enter).</summary>
+    Public Sub TypeKeys(ByVal box As TextBox, ByVal text As String)
+        For Each c In text
+            Call0(box, "WndProc", Message.Create(box.Handle, &H102, New IntPtr(AscW(c)), IntPtr.Zero)) 'WM_CHAR
+        Next
+    End Sub
+
     Public Function Codes(ByVal s As String) As String
         Return String.Join(" ", Array.ConvertAll(s.ToCharArray(), Function(c) CStr(Asc(c))))
     End Function
@@ -91,6 +98,14 @@ Public Class MainformTests
             Call0(f.CB_Pageselect, "OnKeyDown", New KeyEventArgs(Keys.Enter))
             Assert.Equal(c(1), f.CB_Pageselect.Text)
         Next
+    End Sub
+
+    <Fact>
+    Public Sub EditPage_TypedWithEnter_KeepsItsLinesInPreviewAndTa125Code()
+        TypeKeys(f.TextBoxPage, "Line 1" & vbCr & "Line 2" & vbCr & "Line 3" & vbCr & "Line 4")
+        Assert.Equal({"Line 1", "Line 2", "Line 3", "Line 4"}, f.RTFBox_Anzeige.Lines)
+        f.MenuItem_CodeCopy.PerformClick()
+        Assert.Equal(TL_Mainform.Clear_Page & "Line 1" & vbCrLf & "Line 2" & vbCrLf & "Line 3" & vbCrLf & "Line 4", Clipboard.GetText())
     End Sub
 
     <Fact>
