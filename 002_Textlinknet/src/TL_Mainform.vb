@@ -870,6 +870,7 @@ Public Class TL_Mainform
             Page(Ergebnis) = vbNullString
         Next
         CB_Pageselect.Text = "1"
+        Text = DefaultFileName
         Init_Variables()
         Call Refresh_TextBoxVari(ActualPage)
     End Sub
@@ -1254,16 +1255,19 @@ Public Class TL_Mainform
 
             Call PageArray_u_VariArray2rtfBox()                         '--> Seite in RTFBox
             Me.RTFBox_Anzeige.SaveFile(FileSaveTemp.FileName, RichTextBoxStreamType.RichText)
+            Text = FileSaveTemp.FileName
             Textlink_Modified = False
             Vorschau_erstellen()
         End If
     End Sub
 
     Private Sub DateiInhalt2PageArray_u_VariArray()
-
+        Array.Clear(Page, 0, Page.Length)                               '--> Seiten und Variablen leeren wie bei New
+        Init_Variables()
         Call PagetexteAusDateiLaden()
         Call Vari_felder_laden()                                        '--> Vari Page und Variablen aus RTFBox in Array
-        Call PageArray2TextBox()                                        '--> Erste Seite ausgeben
+        Call PageArray2TextBox()                                        '--> gewählte Seite aus der Datei, sonst schreibt der Wechsel die alte hinein
+        CB_Pageselect.Text = "1"                                        '--> Erste Seite ausgeben
         Call Vorschau_erstellen()
         ActualPage = 1
     End Sub

@@ -23,21 +23,19 @@ Public Module Ui
         Return o.GetType().GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(o, args)
     End Function
 
-    ''' <summary>Runs act on the VariForm as soon as the modal dialog is up, then closes it with Cancel if act left it open.</summary>
-    Public Sub OnDialog(ByVal act As Action(Of VariForm), ByVal open As Action)
+    ''' <summary>Runs act on the first visible form that wanted picks as soon as it is up (a modal dialog opened by open).</summary>
+    Public Sub OnForm(ByVal wanted As Func(Of Form, Boolean), ByVal act As Action(Of Form), ByVal open As Action)
         Dim err As Exception = Nothing
         Dim t As New Timer With {.Interval = 50}
         AddHandler t.Tick, Sub()
                                For Each frm As Form In Application.OpenForms
-                                   Dim d = TryCast(frm, VariForm)
-                                   If d Is Nothing OrElse Not d.Visible Then Continue For
+                                   If Not frm.Visible OrElse Not wanted(frm) Then Continue For
                                    t.Stop()
                                    Try
-                                       act(d)
+                                       act(frm)
                                    Catch ex As Exception
                                        err = ex
                                    End Try
-                                   If d.Visible Then d.ButtonCancel.PerformClick()
                                    Return
                                Next
                            End Sub
@@ -45,6 +43,30 @@ Public Module Ui
         open()
         t.Dispose()
         If err IsNot Nothing Then Throw New Exception("in dialog", err)
+    End Sub
+
+    ''' <summary>Runs act on the VariForm as soon as the modal dialog is up, then closes it with Cancel if act left it open.</summary>
+    Public Sub OnDialog(ByVal act As Action(Of VariForm), ByVal open As Action)
+        OnForm(Function(frm) TypeOf frm Is VariForm,
+               Sub(frm)
+                   Dim d = DirectCast(frm, VariForm)
+                   Try
+                       act(d)
+                   Finally
+                       If d.Visible Then d.ButtonCancel.PerformClick()
+                   End Try
+               End Sub, open)
+    End Sub
+
+    ''' <summary>Answers the next file dialog with path (typed into its file name box, then Open or Save) while open runs.</summary>
+    Public Sub OnFileDialog(ByVal path As String, ByVal open As Action)
+        OnForm(Function(frm) frm.GetType().Name = "DialogForm",
+               Sub(frm)
+                   Dim d = frm.GetType().GetField("owner", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(frm)
+                   Dim field = Function(name As String) GetType(FileDialog).GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(d)
+                   DirectCast(field("fileNameComboBox"), ComboBox).Text = path
+                   DirectCast(field("openSaveButton"), Button).PerformClick()
+               End Sub, open)
     End Sub
 
     ''' <summary>Types text into box key by key as the keyboard does (vbCr: Enter).</summary>
@@ -62,10 +84,12 @@ End Module
 Public Class MainformTests
     Implements IDisposable
     Private ReadOnly f As TL_Mainform = NewForm()
+    Private ReadOnly folder As String = Directory.CreateDirectory(IO.Path.Combine(IO.Path.GetTempPath(), "tl_" & Guid.NewGuid().ToString("N"))).FullName
 
     Public Sub Dispose() Implements IDisposable.Dispose
         f.Hide()
         f.Dispose()
+        Directory.Delete(folder, True)
     End Sub
 
     <Fact>
@@ -177,5 +201,56 @@ Public Class MainformTests
         Finally
             g.Hide() : g.Dispose() : IO.File.Delete(path)
         End Try
+    End Sub
+
+    <Fact>
+    Public Sub New_AfterOpen_TakesBackTheNameAndThePages()
+        Dim path = IO.Path.Combine(folder, "A.tlk")
+        f.TextBoxPage.Text = "Page of A"
+        f.Text = path
+        f.MenuItem_save.PerformClick()
+        Dim g = NewForm()
+        Try
+            OnFileDialog(path, Sub() g.MenuItem_open.PerformClick())
+            Assert.Equal({path, "Page of A"}, {g.Text, g.TextBoxPage.Text})
+            g.MenuItem_new.PerformClick()
+            Assert.Equal({"Textlink", ""}, {g.Text, g.TextBoxPage.Text})
+        Finally
+            g.Hide() : g.Dispose()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SaveAsThenSave_WritesTheNewFileOnly()
+        Dim a = IO.Path.Combine(folder, "A.tlk"), b = IO.Path.Combine(folder, "B.tlk")
+        f.TextBoxPage.Text = "Page of A"
+        f.Text = a
+        f.MenuItem_save.PerformClick()
+        OnFileDialog(b, Sub() f.MenuItem_saveas.PerformClick())
+        Assert.Equal(b, f.Text)
+        f.TextBoxPage.Text = "Changed"
+        f.MenuItem_save.PerformClick()
+        Assert.DoesNotContain("Changed", File.ReadAllText(a))
+        Assert.Contains("Changed", File.ReadAllText(b))
+    End Sub
+
+    <Fact>
+    Public Sub Open_AfterALargerDocument_ShowsOnlyTheFilesPagesFromPage1()
+        Dim path = IO.Path.Combine(folder, "Two.tlk")
+        f.TextBoxPage.Text = "Two 1"
+        f.CB_Pageselect.SelectedIndex = 1
+        f.TextBoxPage.Text = "Two 2"
+        f.Text = path
+        f.MenuItem_save.PerformClick()
+        f.CB_Pageselect.SelectedIndex = 2
+        f.TextBoxPage.Text = "Old 3"
+        TL_Mainform.TLVariable(2, 3).Inhalt = "Old"
+        f.CB_Pageselect.SelectedIndex = 1
+        OnFileDialog(path, Sub() f.MenuItem_open.PerformClick())
+        Assert.Equal({"1", "Two 1", "1", ""}, {f.CB_Pageselect.Text, f.TextBoxPage.Text, CStr(TL_Mainform.ActualPage), TL_Mainform.TLVariable(2, 3).Inhalt})
+        f.CB_Pageselect.SelectedIndex = 1
+        Assert.Equal("Two 2", f.TextBoxPage.Text)
+        f.CB_Pageselect.SelectedIndex = 2
+        Assert.Equal("", f.TextBoxPage.Text)
     End Sub
 End Class
