@@ -133,6 +133,20 @@ Public Class MainformTests
     End Sub
 
     <Fact>
+    Public Sub CopyCutAndPaste_OfTheSelection()
+        f.TextBoxPage.Text = "Hello World"
+        f.TextBoxPage.Select(0, 5)
+        f.MenuItem_Copy.PerformClick()
+        Assert.Equal("Hello", Clipboard.GetText())
+        f.TextBoxPage.Select(5, 6)
+        f.MenuItem_Cut.PerformClick()
+        Assert.Equal("Hello", f.TextBoxPage.Text)
+        f.TextBoxPage.Select(0, 0)
+        f.MenuItem_Paste.PerformClick()
+        Assert.Equal(" WorldHello", f.TextBoxPage.Text)
+    End Sub
+
+    <Fact>
     Public Sub MarkUp_BlinkXxlAndDigitalOutputButtons()
         f.TextBoxPage.Text = "ABCDEF"
         Tool(f, "2Hz")
@@ -252,5 +266,13 @@ Public Class MainformTests
         Assert.Equal("Two 2", f.TextBoxPage.Text)
         f.CB_Pageselect.SelectedIndex = 2
         Assert.Equal("", f.TextBoxPage.Text)
+    End Sub
+
+    <Fact>
+    Public Sub About_ShowsProgramAndVersion()
+        Using user As New SerialTests.User()
+            f.MenuItem_About.PerformClick()
+            Assert.StartsWith("Textlink Version ", user.Messages.Single())
+        End Using
     End Sub
 End Class

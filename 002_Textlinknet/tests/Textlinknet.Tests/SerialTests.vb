@@ -71,7 +71,7 @@ Public Class SerialTests
     End Class
 
     ' Answers every message box with Yes (OK) as a user would, keeping its text; cancels the progress box on request.
-    Private NotInheritable Class User
+    Friend NotInheritable Class User
         Implements IDisposable
         Public ReadOnly Messages As New List(Of String)
         Public CancelProgress As Boolean
