@@ -379,7 +379,7 @@ Public Class TL_Mainform
             Dim PosBeiStart As Integer
             Dim i As Integer  'Zeilenzähler Text
             Dim sonderzeichen_in_zeile As Integer
-            PosBeiStart = Me.TextBoxPage.SelectionStart
+            PosBeiStart = Len(Replace(Replace(Mid(Me.TextBoxPage.Text, 1, Me.TextBoxPage.SelectionStart), vbCrLf, vbLf), vbLf, vbCrLf)) 'Stelle im Text mit CR LF (Enter gibt unter Mono nur LF)
             Dim strTextZeilen() As String = Me.TextBoxPage.Lines
 
             For i = 0 To strTextZeilen.GetUpperBound(0)
@@ -421,9 +421,9 @@ Public Class TL_Mainform
                         End Select
                 End Select
             Next i
-            Me.TextBoxPage.Lines = strTextZeilen
+            Me.TextBoxPage.Text = String.Join(vbCrLf, strTextZeilen)
             SchleifeFehler = False
-            Me.TextBoxPage.SelectionStart = PosBeiStart
+            Me.TextBoxPage.Select(PosBeiStart, 0)
         End If
     End Sub
     Private Sub Vorschau_erstellen()
@@ -460,7 +460,7 @@ Public Class TL_Mainform
                         End If
                         inc(Index)
                     End If
-                Case LF
+                Case CR
                 Case Code_DC
                 Case Code_DO
 
@@ -870,6 +870,7 @@ Public Class TL_Mainform
             Page(Ergebnis) = vbNullString
         Next
         CB_Pageselect.Text = "1"
+        Text = DefaultFileName
         Init_Variables()
         Call Refresh_TextBoxVari(ActualPage)
     End Sub
@@ -1254,16 +1255,19 @@ Public Class TL_Mainform
 
             Call PageArray_u_VariArray2rtfBox()                         '--> Seite in RTFBox
             Me.RTFBox_Anzeige.SaveFile(FileSaveTemp.FileName, RichTextBoxStreamType.RichText)
+            Text = FileSaveTemp.FileName
             Textlink_Modified = False
             Vorschau_erstellen()
         End If
     End Sub
 
     Private Sub DateiInhalt2PageArray_u_VariArray()
-
+        Array.Clear(Page, 0, Page.Length)                               '--> Seiten und Variablen leeren wie bei New
+        Init_Variables()
         Call PagetexteAusDateiLaden()
         Call Vari_felder_laden()                                        '--> Vari Page und Variablen aus RTFBox in Array
-        Call PageArray2TextBox()                                        '--> Erste Seite ausgeben
+        Call PageArray2TextBox()                                        '--> gewählte Seite aus der Datei, sonst schreibt der Wechsel die alte hinein
+        CB_Pageselect.Text = "1"                                        '--> Erste Seite ausgeben
         Call Vorschau_erstellen()
         ActualPage = 1
     End Sub
