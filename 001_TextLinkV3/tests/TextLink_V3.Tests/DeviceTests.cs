@@ -86,7 +86,9 @@ public class DeviceTests : IClassFixture<StandIn>
 	[Fact]
 	public void AbsentDeviceIsReportedAndATestAfterAChangeConnectsAnew()
 	{
+		int from = standIn.Output.Length;
 		var model = ConnectedModel();
+		Printed("TA125 received: <ESC>[2J<ESC>[H<ESC>[m", from);   // the live display of the connection is through
 		var ti = model.TiInterface;
 		int errors = 0;
 		ti.Error += (s, e) => errors++;
