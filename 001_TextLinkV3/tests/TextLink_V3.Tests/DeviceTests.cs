@@ -201,6 +201,10 @@ public class DeviceTests : IClassFixture<StandIn>
 			usb = StandIn.OnUsb(Path.Combine(folder, "COM6"));
 			Until(() => ti.IsConnected);
 			Assert.Equal("TI125: Connected COM6", ti.GetInterfaceStatus());
+
+			ti.SelectUsbInterface(false);   // Ethernet chosen in Interface settings, then USB again
+			ti.SelectUsbInterface(true);
+			Assert.Equal("TI125: Connected COM6", ti.GetInterfaceStatus());
 		}
 		finally
 		{
