@@ -60,6 +60,9 @@ Public Module Ui
 
     ''' <summary>Answers the next file dialog with path (typed into its file name box, then Open or Save) while open runs.</summary>
     Public Sub OnFileDialog(ByVal path As String, ByVal open As Action)
+        ' Mono's file dialog goes to the desktop folder when the folder it was last in is gone, and stops at a
+        ' message box when there is no desktop folder either (a home without one, as on a build machine).
+        Directory.CreateDirectory(Environment.GetFolderPath(Environment.SpecialFolder.DesktopDirectory))
         OnForm(Function(frm) frm.GetType().Name = "DialogForm",
                Sub(frm)
                    Dim d = frm.GetType().GetField("owner", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(frm)
