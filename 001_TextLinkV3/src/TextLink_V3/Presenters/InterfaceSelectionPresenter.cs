@@ -98,12 +98,10 @@ namespace TextLink_V3.Presenters
             if (_modelEventsEnabled)
             {
                 _modelEventsEnabled = false;
-                // as MainPresenter: a worker holding the interface lock doesn't wait for the window
-                Action<Delegate> invoke = _view.InvokeRequired ? (Action<Delegate>)(d => _view.BeginInvoke(d)) : d => _view.Invoke(d);
-                invoke(new Action(() => {
+                UpdateWithoutWaiting(_view, () => {
                     UpdateView();
                     _modelEventsEnabled = true;
-                }));
+                });
             }
         }
     }

@@ -366,10 +366,7 @@ namespace TextLink_V3.Presenters
             if (_modelEventsEnabled)
             {
                 _modelEventsEnabled = false;
-                // a worker (live display, transfer) raises this holding the interface lock, which the window may be
-                // waiting for: it doesn't wait for the window
-                Action<Delegate> invoke = _view.InvokeRequired ? (Action<Delegate>)(d => _view.BeginInvoke(d)) : d => _view.Invoke(d);
-                invoke(new Action(() => {
+                UpdateWithoutWaiting(_view, () => {
                     for (int number = 0; number < 8; number++)
                     {
                         _view.SetType(number, _model.GetVariableType(number));
@@ -400,7 +397,7 @@ namespace TextLink_V3.Presenters
                     _view.SetEnableOnlineMenues(_model.TiInterface.IsConnected);
                     _view.SetStatustext(_model.TiInterface.GetInterfaceStatus());
                     _modelEventsEnabled = true;
-                }));
+                });
             }
         }
 

@@ -1,4 +1,5 @@
 using System;
+using System.Windows.Forms;
 using TextLink_V3.View;
 
 namespace TextLink_V3.Presenters
@@ -18,5 +19,13 @@ namespace TextLink_V3.Presenters
 
         protected virtual void OnViewInitialize(object sender, EventArgs e) { }
         protected virtual void OnViewLoad(object sender, EventArgs e) { }
+
+        // A worker (live display, transfer) raises the model's Changed holding the interface lock, which the window
+        // may be waiting for: from a worker the update is posted to the window, not waited for
+        protected static void UpdateWithoutWaiting(Control view, Action update)
+        {
+            if (view.InvokeRequired) { view.BeginInvoke(update); }
+            else { view.Invoke(update); }
+        }
     }
 }
