@@ -54,16 +54,15 @@ public class DeviceTests : IClassFixture<StandIn>
 		return device.Output.IndexOf(text, from);
 	}
 
-	static void Until(Func<bool> condition)
+	static void Until(Func<bool> condition, int milliseconds = 10000)
 	{
 		var watch = Stopwatch.StartNew();
-		while (!condition() && watch.ElapsedMilliseconds < 10000) { Application.DoEvents(); Thread.Sleep(20); }
+		while (!condition() && watch.ElapsedMilliseconds < milliseconds) { Application.DoEvents(); Thread.Sleep(20); }
 	}
 
 	static void Finished(TiInterfaceModel ti)
 	{
-		var watch = Stopwatch.StartNew();
-		while (ti.TransferIsBusy() && watch.ElapsedMilliseconds < 20000) { Application.DoEvents(); Thread.Sleep(20); }
+		Until(() => !ti.TransferIsBusy(), 20000);
 		Assert.False(ti.TransferIsBusy());
 	}
 

@@ -36,14 +36,28 @@ public class MainWindowTests
 		}
 	}
 
-	[Fact]
-	public void MainWindowStartsAndFollowsTheEditorVariablesAndPreview()
+	// The main window as Program.Main joins it (MainModel, MainView, MainPresenter), shown while job runs
+	static void InMainWindow(Action<MainModel, MainView> job)
 	{
 		var model = new MainModel();
 		var view = new MainView();
-		var presenter = new MainPresenter(model, view);
+		new MainPresenter(model, view);
 		view.Show();
 		try
+		{
+			job(model, view);
+		}
+		finally
+		{
+			view.SetAskAtClose(false);
+			view.Dispose();
+		}
+	}
+
+	[Fact]
+	public void MainWindowStartsAndFollowsTheEditorVariablesAndPreview()
+	{
+		InMainWindow((model, view) =>
 		{
 			GuiVariable[] rows = All(view).OfType<GuiVariable>().ToArray();
 			Assert.Equal(8, rows.Length);
@@ -58,18 +72,13 @@ public class MainWindowTests
 			Assert.Equal(Start("[mHi "), model.GetEscSequence());
 			Assert.True(PreviewShowsSomething(view.GetPreviewPanel()));
 
-			// ticking a row inserts its variable at the cursor, Backspace behind it removes it
+			// ticking a row inserts its variable at the cursor
 			editor.Select(3, 0);
 			All(rows[1]).OfType<CheckBox>().Single().Checked = true;
 			Assert.True(model.IsVariableUsed(1));
 			Assert.Equal(Start("[mHi \x1b[2;4;0;0V"), model.GetEscSequence());
 			Assert.True(rows[1].Used);
-		}
-		finally
-		{
-			view.SetAskAtClose(false);
-			view.Dispose();
-		}
+		});
 	}
 
 	// A key pressed in the editor, as the window gets it: WM_KEYDOWN (KeyDown to the presenter, then the editor's
@@ -85,11 +94,7 @@ public class MainWindowTests
 	[Fact]
 	public void DeleteAndBackspaceRemoveAVariableOnlyWhereItStands()
 	{
-		var model = new MainModel();
-		var view = new MainView();
-		new MainPresenter(model, view);
-		view.Show();
-		try
+		InMainWindow((model, view) =>
 		{
 			TiRichTextBox editor = view.GetTiRichTextBox();
 			editor.SelectedText = "Hi ";
@@ -118,56 +123,48 @@ public class MainWindowTests
 			Press(editor, Keys.Back);     // the variable before the cursor goes
 			Assert.False(model.IsVariableUsed(1));
 			Assert.Equal("H", editor.Text);
-		}
-		finally
-		{
-			view.SetAskAtClose(false);
-			view.Dispose();
-		}
+		});
 	}
 
 	[Fact]
 	public void ClosingWithChangedPagesAsksToSaveAndNotAfterSave()
 	{
-		var model = new MainModel();
-		var view = new MainView();
-		new MainPresenter(model, view);
-		string file = Path.GetTempFileName();
-		int asked = 0;
-		// answers the question with Cancel, which keeps the window open
-		var answer = new Timer { Interval = 50 };
-		answer.Tick += (s, e) =>
+		InMainWindow((model, view) =>
 		{
-			foreach (Form form in Application.OpenForms.Cast<Form>().Where(f => f != view).ToArray())
+			string file = Path.GetTempFileName();
+			int asked = 0;
+			// answers the question with Cancel, which keeps the window open
+			var answer = new Timer { Interval = 50 };
+			answer.Tick += (s, e) =>
 			{
-				asked++;
-				All(form).OfType<Button>().First(b => b.Text == "Cancel").PerformClick();
-			}
-		};
-		answer.Start();
-		view.Show();
-		try
-		{
-			view.GetTiRichTextBox().SelectedText = "Changed";
-			view.Close();
-			Assert.Equal(1, asked);
-			Assert.False(view.IsDisposed);
+				foreach (Form form in Application.OpenForms.Cast<Form>().Where(f => f != view).ToArray())
+				{
+					asked++;
+					All(form).OfType<Button>().First(b => b.Text == "Cancel").PerformClick();
+				}
+			};
+			answer.Start();
+			try
+			{
+				view.GetTiRichTextBox().SelectedText = "Changed";
+				view.Close();
+				Assert.Equal(1, asked);
+				Assert.False(view.IsDisposed);
 
-			model.SetFilePath(file);
-			All(view).OfType<MenuStrip>().Single().Items.Cast<ToolStripMenuItem>().First(m => m.Text == "File")
-				.DropDownItems.Cast<ToolStripItem>().First(m => m.Text == "Save").PerformClick();
-			Application.DoEvents();
-			view.Close();
-			Assert.Equal(1, asked);
-			Assert.True(view.IsDisposed);
-		}
-		finally
-		{
-			answer.Dispose();
-			view.SetAskAtClose(false);
-			view.Dispose();
-			File.Delete(file);
-		}
+				model.SetFilePath(file);
+				All(view).OfType<MenuStrip>().Single().Items.Cast<ToolStripMenuItem>().First(m => m.Text == "File")
+					.DropDownItems.Cast<ToolStripItem>().First(m => m.Text == "Save").PerformClick();
+				Application.DoEvents();
+				view.Close();
+				Assert.Equal(1, asked);
+				Assert.True(view.IsDisposed);
+			}
+			finally
+			{
+				answer.Dispose();
+				File.Delete(file);
+			}
+		});
 	}
 
 	static string Start(string rest) { return "\x1b[2J\x1b[H\x1b" + rest; }
