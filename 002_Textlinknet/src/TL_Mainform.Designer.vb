@@ -391,7 +391,7 @@ Partial Class TL_Mainform
         'CB_Pageselect
         '
         Me.CB_Pageselect.Font = New System.Drawing.Font("Microsoft Sans Serif", 10.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.CB_Pageselect.ItemHeight = 16
+        Me.CB_Pageselect.ItemHeight = 17
         Me.CB_Pageselect.Location = New System.Drawing.Point(8, 40)
         Me.CB_Pageselect.Name = "CB_Pageselect"
         Me.CB_Pageselect.Size = New System.Drawing.Size(80, 24)
@@ -700,7 +700,7 @@ Partial Class TL_Mainform
         'CB_PageRecall
         '
         Me.CB_PageRecall.Font = New System.Drawing.Font("Microsoft Sans Serif", 10.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
-        Me.CB_PageRecall.ItemHeight = 16
+        Me.CB_PageRecall.ItemHeight = 17
         Me.CB_PageRecall.Location = New System.Drawing.Point(104, 16)
         Me.CB_PageRecall.Name = "CB_PageRecall"
         Me.CB_PageRecall.Size = New System.Drawing.Size(72, 24)
