@@ -17,7 +17,8 @@ namespace UsbTools {
         public static string getComPortNumber(int vid, int pid) {
             string returnValue = "";
 
-            List<UsbDevice> usbDevices = getMyUSBDevices(vid, pid);
+            // the first with a port: the filter also admits a TI125 entry without one
+            List<UsbDevice> usbDevices = getMyUSBDevices(vid, pid).FindAll(d => d.Name.Contains("COM"));
             if (usbDevices.Count > 0) {
                 int index = usbDevices[0].Name.IndexOf("COM");
                 int length = usbDevices[0].Name.IndexOf(')') - index;

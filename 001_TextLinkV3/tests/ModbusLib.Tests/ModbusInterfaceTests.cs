@@ -48,7 +48,6 @@ namespace ModbusLib.Tests
             }
         }
 
-        // below 32768: TextLink V3 takes the port as a short (TiInterfaceModel.IpAndPortIsValid)
         public static int FreePort()
         {
             for (int port = new Random(Guid.NewGuid().GetHashCode()).Next(10000, 30000); ; port++)

@@ -1,4 +1,6 @@
 using System;
+using System.Collections.Generic;
+using System.Linq;
 using System.Diagnostics;
 using System.IO;
 using System.Threading;
@@ -169,6 +171,47 @@ public class DeviceTests : IClassFixture<StandIn>
 		Printed("|Recall me", Printed("TA125 received: <ESC>[1T"));
 		ti.ReadPageModeRegister40001(out ushort register);
 		Assert.Equal(0x0080, register);
+	}
+
+	// Through the main window's TA125 menu after the TI125 went away: each failure is reported (the message boxes
+	// answered with OK), and the transfer's window, shown meanwhile, closes when the transfer ends
+	[Fact]
+	public void TransferAfterTheTi125WentAwayIsReportedAndItsWindowCloses()
+	{
+		MainWindowTests.InMainWindow((model, view) =>
+		{
+			var reported = new List<string>();
+			var answer = new System.Windows.Forms.Timer { Interval = 50 };
+			answer.Tick += (s, e) =>
+			{
+				foreach (Form form in Application.OpenForms.Cast<Form>().ToArray())
+				{
+					Button ok = MainWindowTests.All(form).OfType<Button>().FirstOrDefault(b => b.Text == "OK");
+					if (ok != null) { reported.Add(form.Text); ok.PerformClick(); }
+				}
+			};
+			ToolStripMenuItem ta125 = view.MainMenuStrip.Items.Cast<ToolStripMenuItem>().Single(m => m.Text == "TA125");
+			answer.Start();
+			try
+			{
+				using (var gone = new StandIn())
+				{
+					// its first answer may take longer than the master waits, while mono compiles it
+					using (var warm = new ModbusLib.ModbusInterface(System.Net.IPAddress.Loopback, gone.Port)) { Until(() => !warm.isBusy()); }
+					Assert.True(Connect(model.TiInterface, "127.0.0.1", gone.Port.ToString()));
+					Printed(gone, "TA125 received: <ESC>[2J<ESC>[H<ESC>[m");   // the live display of the connection is through
+				}
+				ta125.DropDownItems.Cast<ToolStripItem>().Single(m => m.Text == "Master reset").PerformClick();
+				Assert.Equal(new[] { "Comunication error" }, reported);
+				ta125.DropDownItems.Cast<ToolStripItem>().Single(m => m.Text == "Upload pages").PerformClick();
+				Assert.Contains("Comunication error", reported.Skip(1));
+				Assert.False(ta125.Enabled);
+			}
+			finally
+			{
+				answer.Dispose();
+			}
+		});
 	}
 
 	// USB, the default interface: the TI125 is looked up through WMI in the program's working folder, where the

@@ -14,7 +14,7 @@ using Xunit;
 // The main window as Program.Main joins it: MainModel, MainView, MainPresenter.
 public class MainWindowTests
 {
-	static IEnumerable<Control> All(Control parent)
+	internal static IEnumerable<Control> All(Control parent)
 	{
 		foreach (Control child in parent.Controls)
 		{
@@ -37,7 +37,7 @@ public class MainWindowTests
 	}
 
 	// The main window as Program.Main joins it (MainModel, MainView, MainPresenter), shown while job runs
-	static void InMainWindow(Action<MainModel, MainView> job)
+	internal static void InMainWindow(Action<MainModel, MainView> job)
 	{
 		var model = new MainModel();
 		var view = new MainView();

@@ -26,10 +26,10 @@ namespace TextLink_V3.Model
 		public string Port { get { return _port; } set { _port = value; } }
 		public bool Connected { get { return _connected; } set { _connected = value; } }
 
-		public void GetIpAndPort(out IPAddress ip, out short port)
+		public void GetIpAndPort(out IPAddress ip, out ushort port)
 		{
 			IPAddress.TryParse(Regex.Replace(IpAddress, "\\b0+(\\d+)", "$1"), out ip);
-			short.TryParse(Port, out port);
+			ushort.TryParse(Port, out port);
 		}
 
 		public InterfaceConfig Copy()

@@ -352,12 +352,15 @@ namespace TextLink_V3.Model
 				_escQueue.Enqueue(newEscSequence);
 				_LastEscSequence = newEscSequence;
 
-				if (!_busy)
+				// one worker at a time: taken and given back under the lock, so a change queued as it ends starts the next
+				bool start;
+				lock (_escQueue) { start = !_busy; _busy = true; }
+				if (start)
 				{
 					Task.Run(() =>
 					{
-						_busy = true;
 						string message;
+						bool more;
 						do
 						{
 							string lastEscSequence = null;
@@ -369,9 +372,9 @@ namespace TextLink_V3.Model
 							{
 								_tiInterface.WriteNormalMode(lastEscSequence);
 							}
+							lock (_escQueue) { _busy = more = _escQueue.Count > 0; }
 						}
-						while (_escQueue.Count > 0);
-						_busy = false;
+						while (more);
 					});
 				}
 			}

@@ -28,6 +28,7 @@ namespace TextLink_V3.Model
 			{
 				MessageBox.Show("Font files not found!", "Error", MessageBoxButtons.OK, MessageBoxIcon.Hand);
 				Application.Exit();
+				System.Environment.Exit(1);   // Application.Exit alone lets this go on without the fonts
 			}
 
 			// by the family's name: Mono's libgdiplus cannot measure a font made from a private family

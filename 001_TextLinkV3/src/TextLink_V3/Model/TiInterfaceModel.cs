@@ -84,7 +84,10 @@ namespace TextLink_V3.Model
         private void Disconnect()
         {
             _config.ComPort = "";
-            if (_modbusMaster != null) { _modbusMaster.Dispose(); _modbusMaster = null; }
+            lock (interfaceLock)   // not while a transfer writes through it
+            {
+                if (_modbusMaster != null) { _modbusMaster.Dispose(); _modbusMaster = null; }
+            }
             SetConnected(false);
         }
 
@@ -105,7 +108,7 @@ namespace TextLink_V3.Model
                     }
                     else
                     {
-                        _config.GetIpAndPort(out IPAddress ip, out short port);
+                        _config.GetIpAndPort(out IPAddress ip, out ushort port);
                         _modbusMaster = new ModbusInterface(ip, port);
                         ErrorString = "No TI125 with " + _config.IpAddress + " found!";
                     }
@@ -127,6 +130,7 @@ namespace TextLink_V3.Model
 
         public void WriteNormalMode(String data)
         {
+            bool failed = false;
             Connect();
 
             lock (interfaceLock)
@@ -161,8 +165,10 @@ namespace TextLink_V3.Model
                     ErrorString = "No connection to TI125" + Environment.NewLine + "Error: " + _modbusMaster.getStatus().ToString();
                     _modbusMaster.Dispose();
                     _modbusMaster = null;
+                    failed = true;
                 }
             }
+            if (failed) { ErrorEvent(); }   // a transfer stops here and says so; its message box holds no lock
         }
 
         public void ReadPageModeRegister40001(out UInt16 register)
@@ -279,7 +285,7 @@ namespace TextLink_V3.Model
         {
             var onlyDigits = Regex.Replace(_config.IpAddress, @"\b0+(\d+)", "$1");
             Boolean isIp = IPAddress.TryParse(onlyDigits, out IPAddress valuIp);
-            Boolean isPort = Int16.TryParse(_config.Port, out Int16 valuPort);
+            Boolean isPort = UInt16.TryParse(_config.Port, out UInt16 valuPort);
             return (isIp && isPort);
         }
 

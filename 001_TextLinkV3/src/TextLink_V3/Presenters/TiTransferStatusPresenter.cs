@@ -11,14 +11,21 @@ namespace TextLink_V3.Presenters
         private TiTransferStatusView _view;
         private bool _viewEventsEnabled;
         private bool _modelEventsEnabled;
+        private bool _erase;
 
         public void Show(bool erase)
         {
-            _modelEventsEnabled = true;
-            if (erase) { _model.TiInterface.ErasePages(); }
-            else { _model.TiInterface.UpLoadPages(_model.getUsedPages()); }
-            _view.ShowDialog();
+            _erase = erase;
+            _view.ShowDialog();   // the transfer starts as the window loads (OnViewLoad)
             _modelEventsEnabled = false;
+        }
+
+        // the window has its handle now, so the transfer's progress and end can reach it
+        protected override void OnViewLoad(object sender, EventArgs e)
+        {
+            if (_erase) { _model.TiInterface.ErasePages(); }
+            else { _model.TiInterface.UpLoadPages(_model.getUsedPages()); }
+            _modelEventsEnabled = true;
         }
 
         public TiTransferStatusPresenter(MainModel model, TiTransferStatusView view) : base(view)
