@@ -124,7 +124,7 @@ Public Class SBasisDiag
     Private bytRecvBufARR As Byte()
 
 
-    Private Sub comSetTimeout(ByVal comTimeout As Short)
+    Private Sub comSetTimeout(ByVal comTimeout As Integer)
         Dim typCOMMTIMOUTS As COMMTIMEOUTS
 
         If CInt(Val(hCOMM)) = INVALID_HANDLE_VALUE Then Exit Sub
@@ -140,7 +140,7 @@ Public Class SBasisDiag
     End Sub
 
     ''' <summary>
-    ''' Returns -1 only when CreateFile fails, otherwise 0. The port is configured from
+    ''' Returns -1 when CreateFile fails or the port cannot be set up (it is closed again), otherwise 0. The port is configured from
     ''' TL_Mainform.ComPort_Set_typ after Split_ComPortsettings has handled the string.
     ''' </summary>
     Public Function OpenPort(ByVal ComPortSettings As String) As Short
@@ -181,7 +181,8 @@ Public Class SBasisDiag
                 OpenPort = -1
             End If
         Catch ex As Exception
-
+            ClosePort()
+            OpenPort = -1
         End Try
     End Function
 
@@ -353,9 +354,9 @@ Public Class SBasisDiag
     Private Function TBBusAdresse_Checkit() As Boolean
         If IsNumeric(TBBusAdresse.Text) Then
 
-            ' Only values below 128 are accepted. Otherwise focus returns to the box and the
+            ' Only values from 0 to 127 are accepted. Otherwise focus returns to the box and the
             ' caller stops.
-            If CInt(Val(TBBusAdresse.Text)) < 128 Then
+            If CInt(Val(TBBusAdresse.Text)) >= 0 And CInt(Val(TBBusAdresse.Text)) < 128 Then
                 TL_Mainform.Global_BusAdresse = CByte(Val(TBBusAdresse.Text))
                 Return (True)
             Else
@@ -627,7 +628,7 @@ Public Class SBasisDiag
 
                         Write2Port(modbusPackage)
                         PackageStr = Read_String_from_Port(20)
-                        If Asc(PackageStr(9)) = 0 Then
+                        If PackageStr.Length > 9 AndAlso Asc(PackageStr(9)) = 0 Then
                             modbusPackage = Chr(6)
                         Else
                             modbusPackage = "2"

@@ -252,6 +252,7 @@ Public Class TL_Mainform
             Case Else
                 Call PageArray_u_VariArray2rtfBox()                         '--> Seite in RTFBox
                 Me.RTFBox_Anzeige.SaveFile(Me.Text, RichTextBoxStreamType.RichText)
+                Textlink_Modified = False
                 Call Vorschau_erstellen()
         End Select
 
@@ -327,6 +328,7 @@ Public Class TL_Mainform
         dlgOpt = New SBasisDiag
         Me.CB_online.Checked = False
         dlgOpt.ShowDialog()
+        dlgOpt.Dispose()
 
         Call Set_Bus_protokoll_in_statusbar()
     End Sub
@@ -495,6 +497,7 @@ Public Class TL_Mainform
         dlgOpt = New VariForm
 
         dlgOpt.ShowDialog()
+        dlgOpt.Dispose()
         Call Refresh_TextBoxVari(ActualPage)
         Call Vorschau_erstellen()
         SendeTimer.Enabled = CB_online.Checked
@@ -537,7 +540,7 @@ Public Class TL_Mainform
                 Select Case BackupPageSelect
                     Case Is < 1S
                         BackupPageSelect = 1S
-                    Case Is > (maxSeitenAnzahl - 6S)
+                    Case Is > maxSeitenAnzahl
                         BackupPageSelect = maxSeitenAnzahl
                 End Select
                 Me.CB_Pageselect.Text = CStr(BackupPageSelect)
@@ -562,7 +565,7 @@ Public Class TL_Mainform
                 Select Case BackupPageSelect
                     Case Is < 1S
                         BackupPageSelect = 1S
-                    Case Is > (255S - 6S)
+                    Case Is > 255S
                         BackupPageSelect = 255S
                 End Select
                 Me.CB_PageRecall.Text = CStr(BackupPageSelect)
@@ -802,7 +805,7 @@ Public Class TL_Mainform
                 For z = 0 To 11 Step 1
                     TB_DI.Buttons.Item(z).Pushed = CBool(Wert2 And CInt(2 ^ z))
                 Next
-                If CommErrorCounter <> CDbl(Mid(RawData, 15S, 2S)) Then
+                If CommErrorCounter <> HexString2DecZahl(Mid(RawData, 15S, 2S)) Then
 
                     Wert3 = CStr(HexString2DecZahl(Mid(RawData, 17S, 2S)))
                     Me.Label_DI.Text = "DI:" & Wert3
@@ -955,6 +958,7 @@ Public Class TL_Mainform
             End If
 
         End If
+        dlgOpt.Dispose()
         Call Refresh_TextBoxVari(ActualPage)
 
     End Sub
@@ -1116,10 +1120,10 @@ Public Class TL_Mainform
 
                         Do
                             Application.DoEvents()
-                        Loop Until Paketzähler > MaxPaketzähler
+                        Loop Until Paketzähler > MaxPaketzähler Or Not Timer_Profibus_zyklus.Enabled    '--> der Zyklus stoppt, wenn der Slave nicht mehr antwortet
                         Uploadpak_zähler += Paketzähler
                     End If
-                    If StopBefehl Then Exit For
+                    If StopBefehl Or Not Timer_Profibus_zyklus.Enabled Then Exit For
                 Next iLoop
                 uploadbox.Close()
                 Eingabe_elemente_Sperren(True)
@@ -1142,7 +1146,7 @@ Public Class TL_Mainform
                         inc(pstart)
 
                         ActualPage = CByte(iLoop)
-                        Uploadpak_zähler += CInt(Send_Text2TA125(ESC & "[" & CStr(iLoop) & "t" & STX & Clear_Page & Sendetext_generieren(Page(iLoop)) & ETX))
+                        Uploadpak_zähler += CInt(Val(Send_Text2TA125(ESC & "[" & CStr(iLoop) & "t" & STX & Clear_Page & Sendetext_generieren(Page(iLoop)) & ETX)))
                         Send_Text2TA125(Clear_Page & ESC_CursorDown & "Page " & Str(iLoop) & " received")
                     End If
                     If StopBefehl Then Exit For
@@ -1218,9 +1222,9 @@ Public Class TL_Mainform
 
                         Do
                             Application.DoEvents()
-                        Loop Until Paketzähler > MaxPaketzähler
+                        Loop Until Paketzähler > MaxPaketzähler Or Not Timer_Profibus_zyklus.Enabled
 
-                        If StopBefehl Then Exit For
+                        If StopBefehl Or Not Timer_Profibus_zyklus.Enabled Then Exit For
                     Next i
                     uploadbox.Close()
                     Eingabe_elemente_Sperren(True)
@@ -1441,7 +1445,7 @@ Public Class TL_Mainform
             If TLVariable(I, ActualPage).VTyp = 0 Then
                 'Unsichtbare Variable
                 ' Vari füllen
-                Sendestr &= ESC & "[" & CStr(I) & "v" & STX & TLVariable(I, CInt(Me.CB_Pageselect.Text)).Inhalt & ETX
+                Sendestr &= ESC & "[" & CStr(I) & "v" & STX & TLVariable(I, ActualPage).Inhalt & ETX
             End If
         Next
         Return Sendestr
@@ -1678,8 +1682,8 @@ Public Class TL_Mainform
                     SerialDiag.ClosePort()
                     Me.StatusBar_main.Panels(1).Text = "Serial Idle"
                     Send_Text2TA125 = Str(MaxPaketzähler)
-                    ModbusLaeuft = False
                 End If
+                ModbusLaeuft = False
             End If
         End If
     End Function

@@ -132,55 +132,55 @@ Public Class VariForm
 
 
     Private Sub CB_V1_type_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CB_V1_type.SelectedIndexChanged
-        VLen1.Text = VLaenge_begrenzer(VLen1.Text, CB_V1_type.SelectedIndex)
+        VLen1.Text = VLaenge_begrenzer(Val(VLen1.Text), CB_V1_type.SelectedIndex)
         M1.Text = VLaenge_begrenzer(99, CB_V1_type.SelectedIndex)
         Me.Variablen_Typ_Test_u_write(TLVariable(0, 0), CB_V1_type.SelectedIndex, V1.Text, V1)
     End Sub
 
     Private Sub CB_V2_type_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CB_V2_type.SelectedIndexChanged
-        VLen2.Text = VLaenge_begrenzer(VLen2.Text, CB_V2_type.SelectedIndex)
+        VLen2.Text = VLaenge_begrenzer(Val(VLen2.Text), CB_V2_type.SelectedIndex)
         M2.Text = VLaenge_begrenzer(99, CB_V2_type.SelectedIndex)
         Me.Variablen_Typ_Test_u_write(TLVariable(0, 0), CB_V2_type.SelectedIndex, V2.Text, V2)
 
     End Sub
 
     Private Sub CB_V3_type_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CB_V3_type.SelectedIndexChanged
-        VLen3.Text = VLaenge_begrenzer(VLen3.Text, CB_V3_type.SelectedIndex)
+        VLen3.Text = VLaenge_begrenzer(Val(VLen3.Text), CB_V3_type.SelectedIndex)
         M3.Text = VLaenge_begrenzer(99, CB_V3_type.SelectedIndex)
         Me.Variablen_Typ_Test_u_write(TLVariable(0, 0), CB_V3_type.SelectedIndex, V3.Text, V3)
 
     End Sub
 
     Private Sub CB_V4_type_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CB_V4_type.SelectedIndexChanged
-        VLen4.Text = VLaenge_begrenzer(VLen4.Text, CB_V4_type.SelectedIndex)
+        VLen4.Text = VLaenge_begrenzer(Val(VLen4.Text), CB_V4_type.SelectedIndex)
         M4.Text = VLaenge_begrenzer(99, CB_V4_type.SelectedIndex)
         Me.Variablen_Typ_Test_u_write(TLVariable(0, 0), CB_V4_type.SelectedIndex, V4.Text, V4)
 
     End Sub
 
     Private Sub CB_V5_type_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CB_V5_type.SelectedIndexChanged
-        VLen5.Text = VLaenge_begrenzer(VLen5.Text, CB_V5_type.SelectedIndex)
+        VLen5.Text = VLaenge_begrenzer(Val(VLen5.Text), CB_V5_type.SelectedIndex)
         M5.Text = VLaenge_begrenzer(99, CB_V5_type.SelectedIndex)
         Me.Variablen_Typ_Test_u_write(TLVariable(0, 0), CB_V5_type.SelectedIndex, V5.Text, V5)
 
     End Sub
 
     Private Sub CB_V6_type_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CB_V6_type.SelectedIndexChanged
-        VLen6.Text = VLaenge_begrenzer(VLen6.Text, CB_V6_type.SelectedIndex)
+        VLen6.Text = VLaenge_begrenzer(Val(VLen6.Text), CB_V6_type.SelectedIndex)
         M6.Text = VLaenge_begrenzer(99, CB_V6_type.SelectedIndex)
         Me.Variablen_Typ_Test_u_write(TLVariable(0, 0), CB_V6_type.SelectedIndex, V6.Text, V6)
 
     End Sub
 
     Private Sub CB_V7_type_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CB_V7_type.SelectedIndexChanged
-        VLen7.Text = VLaenge_begrenzer(VLen7.Text, CB_V7_type.SelectedIndex)
+        VLen7.Text = VLaenge_begrenzer(Val(VLen7.Text), CB_V7_type.SelectedIndex)
         M7.Text = VLaenge_begrenzer(99, CB_V7_type.SelectedIndex)
         Me.Variablen_Typ_Test_u_write(TLVariable(0, 0), CB_V7_type.SelectedIndex, V7.Text, V7)
 
     End Sub
 
     Private Sub CB_V8_type_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CB_V8_type.SelectedIndexChanged
-        VLen8.Text = VLaenge_begrenzer(VLen8.Text, CB_V8_type.SelectedIndex)
+        VLen8.Text = VLaenge_begrenzer(Val(VLen8.Text), CB_V8_type.SelectedIndex)
         M8.Text = VLaenge_begrenzer(99, CB_V8_type.SelectedIndex)
         Me.Variablen_Typ_Test_u_write(TLVariable(0, 0), CB_V8_type.SelectedIndex, V8.Text, V8)
 
@@ -226,9 +226,9 @@ Public Class VariForm
 
         I = 1
         Do
-            Laenge_neu = VLaenge_begrenzer(CL(I).text, CB(I).SelectedIndex)
+            Laenge_neu = VLaenge_begrenzer(Val(CL(I).text), CB(I).SelectedIndex)
 
-            If CInt(CL(I).text) = Laenge_neu Then
+            If IsNumeric(CL(I).text) AndAlso CInt(CL(I).text) = Laenge_neu Then
                 'Alles ok.
                 TLVariable(I, ActualPage).VLaenge = Laenge_neu
             Else
@@ -366,7 +366,7 @@ Public Class VariForm
             Case 2 'Integer8
                 Dim Zahl As Long
                 If IsNumeric(VInhalt) Then
-                    Zahl = CLng(VInhalt)
+                    Zahl = CLng(Math.Max(Math.Min(CDbl(VInhalt), 1.0E+10), -1.0E+10))   ' held beyond every range: a value too large for a Long is refused below, not thrown
                     If Zahl >= -128 And Zahl <= 127 Then
                         TL_Vari.Code = Encode_Integer8(Zahl)
                         TL_Vari.Inhalt = Mid(Zahl.ToString, 1, TL_Vari.VLaenge)
@@ -385,7 +385,7 @@ Public Class VariForm
             Case 3 'Integer16
                 Dim Zahl As Long
                 If IsNumeric(VInhalt) Then
-                    Zahl = CLng(VInhalt)
+                    Zahl = CLng(Math.Max(Math.Min(CDbl(VInhalt), 1.0E+10), -1.0E+10))
                     If Zahl >= -32768 And Zahl <= 32767 Then
                         TL_Vari.Code = Encode_Integer16(Zahl)
                         TL_Vari.Inhalt = Mid(Zahl.ToString, 1, TL_Vari.VLaenge)
@@ -404,7 +404,7 @@ Public Class VariForm
             Case 4 'Integer32
                 Dim Zahl As Long
                 If IsNumeric(VInhalt) Then
-                    Zahl = CLng(VInhalt)
+                    Zahl = CLng(Math.Max(Math.Min(CDbl(VInhalt), 1.0E+10), -1.0E+10))
                     If Zahl >= -2147483648L And Zahl <= 2147483647L Then
                         TL_Vari.Code = Encode_Integer32(Zahl)
                         TL_Vari.Inhalt = Mid(Zahl.ToString, 1, TL_Vari.VLaenge)
@@ -423,7 +423,7 @@ Public Class VariForm
 
             Case 5 'Unsigned8
                 If IsNumeric(VInhalt) Then
-                    Zaehler = CInt(Mid(VInhalt, 1, 4))
+                    Zaehler = CInt(Math.Max(Math.Min(CDbl(VInhalt), 1.0E+9), -1.0E+9))
                     If Zaehler >= 0 And Zaehler <= 255 Then
                         TL_Vari.Code = Encode_Unsigned8(Zaehler)
                         'Inhalt abschneiden so das die Vari immer in die Länge reinpasst.
@@ -442,7 +442,7 @@ Public Class VariForm
 
             Case 6 'Unsigned16
                 If IsNumeric(VInhalt) Then
-                    Zaehler = CInt(VInhalt)
+                    Zaehler = CInt(Math.Max(Math.Min(CDbl(VInhalt), 1.0E+9), -1.0E+9))
                     If Zaehler >= 0 And Zaehler <= 65535 Then
                         TL_Vari.Code = Encode_Unsigned16(Zaehler)
                         TL_Vari.Inhalt = Mid(Zaehler.ToString, 1, TL_Vari.VLaenge)
@@ -462,7 +462,7 @@ Public Class VariForm
             Case 7 'Unsigned32
                 Dim Zahl As Long
                 If IsNumeric(VInhalt) Then
-                    Zahl = CLng(VInhalt)
+                    Zahl = CLng(Math.Max(Math.Min(CDbl(VInhalt), 1.0E+10), -1.0E+10))
                     If Zahl >= 0 And Zahl <= 4294967295L Then
                         TL_Vari.Code = Encode_Unsigned32(Zahl)
                         TL_Vari.Inhalt = Mid(Zahl.ToString, 1, TL_Vari.VLaenge)
@@ -480,7 +480,7 @@ Public Class VariForm
 
             Case 8 'Floating-Point
                 If IsNumeric(VInhalt) Then
-                    VInhalt = VInhalt.Replace(".", ",")
+                    VInhalt = VInhalt.Replace(".", Globalization.CultureInfo.CurrentCulture.NumberFormat.NumberDecimalSeparator)
                     Dim Wert As Single
                     Wert = CSng(VInhalt)
                     If Wert >= Single.MinValue And Wert <= Single.MaxValue Then

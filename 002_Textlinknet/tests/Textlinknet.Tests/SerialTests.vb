@@ -139,6 +139,10 @@ Public Class SerialTests
     Public Sub StxEtx_UploadThenPageRecall_ShowsTheStoredPage()
         Using standIn As New StandIn("stx", 0), user As New User(), form As TL_Mainform = ShowMainform()
             form.TextBoxPage.Text = "Hello TA125"
+            ' port 8 is absent: nothing is sent, and the next upload on port 7 still goes out
+            TL_Mainform.ComPort_Settings = "8,9600,8,N,1,512"
+            form.MenuItem_Upload.PerformClick()
+            TL_Mainform.ComPort_Settings = "7,9600,8,N,1,512"
             form.MenuItem_Upload.PerformClick()
             Assert.True(standIn.WaitFor("TA125 received: <ESC>[2J<ESC>[H<ESC>[0m " & vbLf), standIn.Output)
             Assert.Contains("TA125 page 1 stored: <ESC>[2J<ESC>[H<ESC>[0mHello TA125" & vbLf, standIn.Output)
@@ -146,6 +150,10 @@ Public Class SerialTests
             form.CB_PageRecall.SelectedIndex = 0
             Assert.True(standIn.WaitFor("TA125 received: <ESC>[1T"), standIn.Output)
             Assert.Contains("  |Hello TA125 ", standIn.Output.Substring(recalled))
+            ' the variables sent with a recalled page are its own, not those of the page in the editor
+            TL_Mainform.TLVariable(1, 2).Inhalt = "Two"
+            form.CB_PageRecall.SelectedIndex = 1
+            Assert.True(standIn.WaitFor("TA125 received: <ESC>[1v<STX>Two<ETX>"), standIn.Output)
             Assert.Empty(user.Messages)
         End Using
     End Sub
@@ -176,6 +184,8 @@ Public Class SerialTests
     <Fact>
     Public Sub Profibus_CheckConnectionInitsAndGoesOnline_ShowsTheDigitalInputs()
         Using standIn As New StandIn("profibus", 2, " --di 0x0A5"), user As New User(), form As TL_Mainform = ShowMainform()
+            ' the handshake's toggle bit as at the program's start (another test's telegrams leave it either way)
+            GetType(TL_Mainform).Assembly.GetType("Textlink.net.Profibus").GetField("Trans_hs_new", BindingFlags.NonPublic Or BindingFlags.Static).SetValue(Nothing, False)
             form.MenuItem_CheckConnection.PerformClick()
             Dim until As Date = Now.AddSeconds(10)
             While form.StatusBar_main.Panels(1).Text <> "Accomplished" AndAlso Now < until
@@ -183,9 +193,32 @@ Public Class SerialTests
             End While
             Assert.Equal("DI:165", form.Label_DI.Text)
             Assert.Equal("101001010000", String.Concat(form.TB_DI.Buttons.Cast(Of ToolBarButton).Select(Function(b) If(b.Pushed, "1", "0"))))
+            form.Akt_DI_Felder("68070768" & "05" & "03" & "08" & "8A" & "5A" & "00" & "5A")   ' a status byte with a letter digit
+            Assert.Equal("DI:90", form.Label_DI.Text)
             Assert.Equal(2, user.Messages.Count)
             Assert.EndsWith("Try to Init the slave?", user.Messages(0))
             Assert.Equal("Slave ready", user.Messages(1))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Profibus_Upload_EndsWhenTheSlaveIsGone()
+        Using standIn As New StandIn("profibus", 2), user As New User(), form As TL_Mainform = ShowMainform(), dialog As New SBasisDiag()
+            dialog.ZW_Busprotokoll = SBasisDiag.Busprotocol.profibus
+            dialog.Button_initSlave_Click(dialog.Button_initSlave, EventArgs.Empty)
+            form.TextBoxPage.Text = "One"
+            form.CB_Pageselect.SelectedIndex = 1
+            form.TextBoxPage.Text = String.Join(vbCrLf, Enumerable.Repeat(New String("2"c, 40), 4))
+            ' the stand-in ends once page 1 is stored; past 30 s the test itself lets the upload go
+            Dim released As Boolean, until As Date = Now.AddSeconds(30)
+            Dim watch As New Timer With {.Interval = 100, .Enabled = True}
+            AddHandler watch.Tick, Sub()
+                                       If standIn.Output.Contains("TA125 page 1 stored") Then standIn.Dispose()
+                                       If Now > until Then released = True : TL_Mainform.StopBefehl = True : TL_Mainform.Paketzähler = TL_Mainform.MaxPaketzähler + 1
+                                   End Sub
+            form.MenuItem_Upload.PerformClick()
+            watch.Dispose()
+            Assert.False(released, "the upload waited on for a slave that was gone")
         End Using
     End Sub
 
@@ -232,6 +265,18 @@ Public Class SerialTests
                 Next
             End Try
             Assert.Empty(user.Messages)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Settings_TestAt300Baud_FindsTheTa125AndKeepsTheSpeed()
+        Using standIn As New StandIn("stx", 0), user As New User(), dialog As New SBasisDiag()
+            dialog.Show()
+            dialog.ListBoxBaud.TopIndex = 0   ' 300 baud, the first of the list
+            dialog.TabControl1.SelectedTab = dialog.TabPage2
+            dialog.ButtonTest.PerformClick()
+            Assert.Equal("The connection to TA125 is Ok", dialog.Failure_Label.Text)
+            Assert.StartsWith("7,300,", TL_Mainform.ComPort_Settings)
         End Using
     End Sub
 

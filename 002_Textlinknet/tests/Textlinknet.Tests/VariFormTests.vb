@@ -44,13 +44,16 @@ Public Class VariFormTests
                      d.CB_V2_type.SelectedIndex = 5 'choosing the type already refuses text for a number
                      steps.Add(d.V2.Text)
                      d.V2.Text = "300"
+                     d.VLen2.Text = ""
+                     d.ButtonOk.PerformClick()
+                     steps.Add(d.VLen2.Text & "," & (d.ActiveControl Is d.VLen2) & "," & d.Visible)
                      d.VLen2.Text = "9"
                      d.ButtonOk.PerformClick()
                      steps.Add(d.VLen2.Text & "," & (d.ActiveControl Is d.VLen2) & "," & d.Visible)
                      d.ButtonOk.PerformClick()
                      steps.Add(d.V2.Text & "," & (d.ActiveControl Is d.V2) & "," & d.Visible)
                  End Sub, Sub() Tool(f, "SetV"))
-        Assert.Equal({"", "3,True,True", "0,True,True"}, steps)
+        Assert.Equal({"", "1,True,True", "3,True,True", "0,True,True"}, steps)
         Assert.Equal("T=", f.TextBoxPage.Text)
         Assert.Equal("", TL_Mainform.TLVariable(2, 1).Inhalt)
     End Sub
@@ -106,6 +109,20 @@ Public Class VariFormTests
             Assert.Equal(shown, input)
             Assert.Null(v.Code)
         End If
+    End Sub
+
+    <Fact>
+    Public Sub TypeTest_FloatingPoint_TakesTheDotUnderAnEnglishCultureToo()
+        Dim culture = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("en-US")
+        Try
+            Dim d As New VariForm
+            Dim v As New TL_Mainform.TL_vari_typ With {.VLaenge = 8}
+            Assert.True(d.Variablen_Typ_Test_u_write(v, 8, "12.5", d.V1))
+            Assert.Equal("65 72 0 0", Codes(v.Code))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
     End Sub
 
     <Fact>
