@@ -2,7 +2,6 @@ using System;
 using System.Linq;
 using System.Windows.Forms;
 using TextLink_V3.Presenters;
-using TTextLink_V3.Model;
 using System.Collections.Concurrent;
 using System.Threading.Tasks;
 using System.Collections.Generic;

@@ -41,7 +41,7 @@ namespace TextLink_V3.Model
 			for (int i = 0; i < 8; i++)
 			{
 				rtb.SelectionLength = 0;
-				TTextLink_V3.Model.TempVar tmpVar = new TTextLink_V3.Model.TempVar(rtb, MVariable.GetCharForIndex(i));
+				TempVar tmpVar = new TempVar(rtb, MVariable.GetCharForIndex(i));
 				if (tmpVar.Start != -1)
 				{
 					if (!_model.IsVariableUsed(i))
@@ -60,7 +60,7 @@ namespace TextLink_V3.Model
 
 				while (tmpVar.Start != -1)   // remove further occurrences
 				{
-					tmpVar = new TTextLink_V3.Model.TempVar(rtb, MVariable.GetCharForIndex(i), tmpVar.End);
+					tmpVar = new TempVar(rtb, MVariable.GetCharForIndex(i), tmpVar.End);
 					if (tmpVar.Start != -1)
 					{
 						rtb.Select(tmpVar.Start, tmpVar.Length);
@@ -79,7 +79,7 @@ namespace TextLink_V3.Model
 				for (int i = 0; i < 8; i++)
 				{
 					rtb.SelectionLength = 0;
-					TTextLink_V3.Model.TempVar tmpVar = new TTextLink_V3.Model.TempVar(rtb, MVariable.GetCharForIndex(i));
+					TempVar tmpVar = new TempVar(rtb, MVariable.GetCharForIndex(i));
 					if (tmpVar.Start != -1)
 					{
 						rtb.Select(tmpVar.Start, tmpVar.Length);
@@ -117,7 +117,7 @@ namespace TextLink_V3.Model
 				for (int i = 0; i < 8; i++)
 				{
 					rtb.SelectionLength = 0;
-					TTextLink_V3.Model.TempVar tmpVar = new TTextLink_V3.Model.TempVar(rtb, MVariable.GetCharForIndex(i));
+					TempVar tmpVar = new TempVar(rtb, MVariable.GetCharForIndex(i));
 					if (tmpVar.Start != -1)
 					{
 						rtb.Select(tmpVar.Start, tmpVar.Length);
@@ -153,7 +153,7 @@ namespace TextLink_V3.Model
 						char varChar;
 						if (isInVar(rtb, rtb.SelectionStart, out varChar))
 						{
-							TTextLink_V3.Model.TempVar tmpVar = new TTextLink_V3.Model.TempVar(rtb, varChar, rtb.SelectionStart);
+							TempVar tmpVar = new TempVar(rtb, varChar, rtb.SelectionStart);
 							rtb.Select(tmpVar.Start, tmpVar.Length);
 						}
 					}
@@ -162,12 +162,12 @@ namespace TextLink_V3.Model
 						char varChar;
 						if (isInVar(rtb, rtb.SelectionStart, out varChar))
 						{
-							TTextLink_V3.Model.TempVar leftVar = new TTextLink_V3.Model.TempVar(rtb, varChar, rtb.SelectionStart);
+							TempVar leftVar = new TempVar(rtb, varChar, rtb.SelectionStart);
 							rtb.Select(leftVar.Start, leftVar.Length);
 						}
 						if (isInVar(rtb, rtb.SelectionStart + rtb.SelectionLength, out varChar))
 						{
-							TTextLink_V3.Model.TempVar rightVar = new TTextLink_V3.Model.TempVar(rtb, varChar, rtb.SelectionStart + rtb.SelectionLength);
+							TempVar rightVar = new TempVar(rtb, varChar, rtb.SelectionStart + rtb.SelectionLength);
 							rtb.Select(rtb.SelectionStart, rightVar.End - rtb.SelectionStart);
 						}
 					}

@@ -1,7 +1,7 @@
 using System.Linq;
 using System.Windows.Forms;
 
-namespace TTextLink_V3.Model {
+namespace TextLink_V3.Model {
     class TempVar {
         private int _number;
         private int _varStart;
@@ -12,7 +12,7 @@ namespace TTextLink_V3.Model {
         public int End { get { return _varStart + _length; } }
 
         public TempVar (RichTextBox rtb, char c, int startIndex = 0) {
-            _number = TextLink_V3.Model.MVariable.GetIndexForChar(c);
+            _number = MVariable.GetIndexForChar(c);
             _length = 0;
             _varStart = -1;
 
