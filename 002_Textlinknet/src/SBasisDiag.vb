@@ -125,18 +125,18 @@ Public Class SBasisDiag
 
 
     Private Sub comSetTimeout(ByVal comTimeout As Integer)
-        Dim typCOMMTIMOUTS As COMMTIMEOUTS
+        Dim typCOMMTIMEOUTS As COMMTIMEOUTS
 
         If CInt(Val(hCOMM)) = INVALID_HANDLE_VALUE Then Exit Sub
 
-        typCOMMTIMOUTS.ReadIntervalTimeout = 0
-        typCOMMTIMOUTS.ReadTotalTimeoutMultiplier = 0
+        typCOMMTIMEOUTS.ReadIntervalTimeout = 0
+        typCOMMTIMEOUTS.ReadTotalTimeoutMultiplier = 0
         ' With the interval and multiplier at 0, each ReadFile waits at most 1000 ms for the
         ' requested count, then returns whatever has arrived, possibly nothing.
-        typCOMMTIMOUTS.ReadTotalTimeoutConstant = 1000
-        typCOMMTIMOUTS.WriteTotalTimeoutMultiplier = 10
-        typCOMMTIMOUTS.WriteTotalTimeoutConstant = comTimeout
-        SetCommTimeouts(Val(hCOMM), typCOMMTIMOUTS)
+        typCOMMTIMEOUTS.ReadTotalTimeoutConstant = 1000
+        typCOMMTIMEOUTS.WriteTotalTimeoutMultiplier = 10
+        typCOMMTIMEOUTS.WriteTotalTimeoutConstant = comTimeout
+        SetCommTimeouts(Val(hCOMM), typCOMMTIMEOUTS)
     End Sub
 
     ''' <summary>
@@ -256,7 +256,7 @@ Public Class SBasisDiag
     End Function
 
 
-    Private Sub SerialForm_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub SBasisDiag_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Dim Settings As String
         Dim Commapos As Integer
         Dim Port As Short
@@ -368,7 +368,7 @@ Public Class SBasisDiag
             Return (False)
         End If
     End Function
-    Private Sub ListBox_Busprotocol_MouseUp(ByVal sender As Object, ByVal e As System.EventArgs) Handles ListBox_Busprotocol.MouseLeave
+    Private Sub ListBox_Busprotocol_MouseLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles ListBox_Busprotocol.MouseLeave
         ListBox_Busprotocol_SelectedIndexChanged(sender, e)
 
     End Sub
@@ -446,7 +446,7 @@ Public Class SBasisDiag
     ''' Runs once: it disables itself, resets all three captions and hides the result label,
     ''' whichever action started it.
     ''' </summary>
-    Private Sub Timer1s_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer_Displays.Tick
+    Private Sub Timer_Displays_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer_Displays.Tick
         'Text des Busy lables löschen
         Timer_Displays.Enabled = False
         ButtonTest.Text = "Test"

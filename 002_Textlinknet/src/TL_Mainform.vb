@@ -213,7 +213,7 @@ Public Class TL_Mainform
 
     End Sub
 
-    Private Sub Form1_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
+    Private Sub MainForm_Closing(ByVal sender As Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
         If Textlink_Modified Then
             Select Case MsgBox("Save Changes?", MsgBoxStyle.YesNoCancel Or MsgBoxStyle.Question)
                 Case MsgBoxResult.Yes
@@ -593,12 +593,12 @@ Public Class TL_Mainform
         CB_PageRecall.Enabled = True
     End Sub
 
-    Public Sub Eingabe_elemente_Sperren(ByVal sperren As Boolean)
-        Me.TextBoxPage.Enabled = sperren
-        Me.CB_Pageselect.Enabled = sperren
-        Me.CB_PageRecall.Enabled = sperren
-        Me.CB_show.Enabled = sperren
-        Me.CB_Clear.Enabled = sperren
+    Public Sub Eingabe_elemente_Sperren(ByVal freigeben As Boolean)
+        Me.TextBoxPage.Enabled = freigeben
+        Me.CB_Pageselect.Enabled = freigeben
+        Me.CB_PageRecall.Enabled = freigeben
+        Me.CB_show.Enabled = freigeben
+        Me.CB_Clear.Enabled = freigeben
     End Sub
     Private Sub CB_online_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CB_online.CheckedChanged
         Timer_Profibus_zyklus.Enabled = CB_online.Checked And Global_Busprotokoll = 2
@@ -1166,12 +1166,12 @@ Public Class TL_Mainform
     End Sub
 
     Private Sub Clear_all_Pages_in_TA125()
-        Dim uploadbox As Busy_Box
+        Dim erasebox As Busy_Box
         Dim i As Integer
         Dim onlinestatus As Boolean
         Dim SerialDiag As SBasisDiag
 
-        uploadbox = New Busy_Box
+        erasebox = New Busy_Box
         SerialDiag = New SBasisDiag
         i = CInt(MsgBox("Are you sure to erase all Pages on TA125?", MsgBoxStyle.YesNo Or MsgBoxStyle.Exclamation))
         If i = CInt(MsgBoxResult.Yes) Then
@@ -1181,19 +1181,19 @@ Public Class TL_Mainform
                     Me.CB_online.Checked = False
                     StopBefehl = False
                     Me.StatusBar_main.Panels(2).Text = "Erasing .."
-                    uploadbox.Text = "Erasing Pages in TA125"
-                    uploadbox.Show()
+                    erasebox.Text = "Erasing Pages in TA125"
+                    erasebox.Show()
 
                     For i = 1 To maxSeitenAnzahl
-                        uploadbox.Label1.Text = "Erase Page " & CStr(i) & Chr(10) & Chr(10) & "(" _
+                        erasebox.Label1.Text = "Erase Page " & CStr(i) & Chr(10) & Chr(10) & "(" _
                         & FormatPercent(i / 256, 0) & ")"
-                        uploadbox.ProgressBar1.Value = i
+                        erasebox.ProgressBar1.Value = i
                         Me.StatusBar_main.Panels(2).Text = "Erase Page " & CStr(i)
                         Call Send_Text2TA125(ESC & "[" & CStr(i) & "t" & STX & ETX)
 
                         If StopBefehl Then Exit For
                     Next i
-                    uploadbox.Close()
+                    erasebox.Close()
                     Me.StatusBar_main.Panels(2).Text = ""
                     Me.CB_online.Checked = onlinestatus
                 Case 2
@@ -1209,13 +1209,13 @@ Public Class TL_Mainform
                     Eingabe_elemente_Sperren(False)
                     StopBefehl = False
                     Me.StatusBar_main.Panels(2).Text = "Erasing .."
-                    uploadbox.Text = "Erasing Pages in TA125"
-                    uploadbox.Show()
+                    erasebox.Text = "Erasing Pages in TA125"
+                    erasebox.Show()
 
                     For i = 1 To maxSeitenAnzahl
-                        uploadbox.Label1.Text = "Erase Page " & CStr(i) & Chr(10) & Chr(10) & "(" _
+                        erasebox.Label1.Text = "Erase Page " & CStr(i) & Chr(10) & Chr(10) & "(" _
                         & FormatPercent(i / 256, 0) & ")"
-                        uploadbox.ProgressBar1.Value = i
+                        erasebox.ProgressBar1.Value = i
                         Paketzähler = 1
                         MaxPaketzähler = 1
                         Blinder_Packetteiler(ESC & "[" & CStr(i) & "t" & STX & ETX, Profibus_Packetgroesse)
@@ -1226,7 +1226,7 @@ Public Class TL_Mainform
 
                         If StopBefehl Or Not Timer_Profibus_zyklus.Enabled Then Exit For
                     Next i
-                    uploadbox.Close()
+                    erasebox.Close()
                     Eingabe_elemente_Sperren(True)
 
                     Me.StatusBar_main.Panels(2).Text = ""
@@ -1513,7 +1513,7 @@ Public Class TL_Mainform
     Private Function Send_Text2TA125(ByVal Sendetext As String) As String
         Dim iLoop As Int16
         Dim strAnswer As String
-        Dim ModBus_antwort As String
+        Dim ModBus_anfrage As String
         Dim wartezeit As Integer
         Dim DoneNext As DateTime
         Dim ModBusCounter As Integer
@@ -1599,8 +1599,8 @@ Public Class TL_Mainform
                                     Application.DoEvents()
                                 Loop Until Now > DoneNext
                                 strAnswer = SerialDiag.Read_String_from_Port(20S)
-                                ModBus_antwort = Create_Read_ModBus_Register(0, 1)
-                                SerialDiag.Write2Port(ModBus_antwort)
+                                ModBus_anfrage = Create_Read_ModBus_Register(0, 1)
+                                SerialDiag.Write2Port(ModBus_anfrage)
                                 DoneNext = Now.AddMilliseconds(wartezeit)
                                 Do
                                     Application.DoEvents()
@@ -1630,8 +1630,8 @@ Public Class TL_Mainform
                                     If (ModBus_paketz1 = -1) And (Zusaetzicher_Modbus_CommEvent_Check) Then
                                         ModBus_paketz1 = CommEvCounterholen(SerialDiag, wartezeit, -1)
                                     End If
-                                    ModBus_antwort = GetModBusStr(RS232_Paket(iLoop))
-                                    SerialDiag.Write2Port(ModBus_antwort)
+                                    ModBus_anfrage = GetModBusStr(RS232_Paket(iLoop))
+                                    SerialDiag.Write2Port(ModBus_anfrage)
 
                                     DoneNext = Now.AddMilliseconds(wartezeit)
                                     strAnswer = ""

@@ -122,7 +122,7 @@ Public Class VariForm
         Enable_VariNr(8)
     End Sub
 
-    Private Sub UserPass_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles V1.KeyPress, V2.KeyPress, V3.KeyPress, V4.KeyPress, V5.KeyPress, V6.KeyPress, V7.KeyPress, V8.KeyPress
+    Private Sub V_KeyPress(ByVal sender As System.Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles V1.KeyPress, V2.KeyPress, V3.KeyPress, V4.KeyPress, V5.KeyPress, V6.KeyPress, V7.KeyPress, V8.KeyPress
         If e.KeyChar = ChrW(Keys.Return) Then   'Return-Taste.
 
             ButtonOk_Click(sender, e)
@@ -319,7 +319,7 @@ Public Class VariForm
     End Function
 
     Function Variablen_Typ_Test_u_write(ByRef TL_Vari As TL_vari_typ, ByVal VTyp As Byte, ByRef VInhalt As String, ByVal Element As Object) As Boolean
-        Dim Nkomma As Integer
+        Dim Vorkomma As Integer
         Dim Zaehler As Integer
         Dim ergebnis As Boolean = False 'Schauen ob alles richtig verlief.
 
@@ -488,7 +488,7 @@ Public Class VariForm
                         TL_Vari.Inhalt = Mid(Wert.ToString, 1, TL_Vari.VLaenge)
 
                         'Nun wird noch ausgerechnet wieviele Kommastellen relevant sind.
-                        AnalyseFloat(Wert.ToString, Nkomma, Zaehler)
+                        AnalyseFloat(Wert.ToString, Vorkomma, Zaehler)
                         TL_Vari.Nkomma = Zaehler
                         ergebnis = True
                     Else
