@@ -10,7 +10,7 @@ Module Modbus_fkt
     Public Const modbus_cmd_read_holding_registers As Short = 3
     Public Const modbus_cmd_fetch_comm_event_counter As Short = 11
 
-    Public Const Modbus_Testzeichen As String = ".." ' wird noch nicht genutzt
+    Public Const Modbus_Testzeichen As String = ".."
 
     ''' <summary>
     ''' Wraps eingang in a preset-multiple-registers frame at start register 1; eingang itself is
@@ -35,7 +35,7 @@ Module Modbus_fkt
             APDU = APDU & Chr(0)  'Strom muss 0 gestellt werden
         End If
         ' Register count and byte count are one byte each, and both high bytes are fixed at 0.
-        aSend = Chr(TL_Mainform.Global_BusAdresse) & Chr(&H10) & Chr(0) & Chr(1) & Chr(0) & Chr(CInt(Len(APDU) / 2)) & Chr(Len(APDU)) & APDU
+        aSend = Chr(TL_Mainform.Global_BusAdresse) & Chr(modbus_cmd_preset_multiple_registers) & Chr(0) & Chr(1) & Chr(0) & Chr(CInt(Len(APDU) / 2)) & Chr(Len(APDU)) & APDU
 
         aHexstr = ""
         For loop_i = 1 To Len(aSend)
@@ -62,7 +62,7 @@ Module Modbus_fkt
         Dim loop_i As Short
         Dim Sendeanforderung As String
 
-        aSend = Chr(TL_Mainform.Global_BusAdresse) & Chr(3) & Chr(0) & Chr(Startadresse) & Chr(0) & Chr(Anzahl_Register)
+        aSend = Chr(TL_Mainform.Global_BusAdresse) & Chr(modbus_cmd_read_holding_registers) & Chr(0) & Chr(Startadresse) & Chr(0) & Chr(Anzahl_Register)
 
 
         aHexstr = ""
@@ -85,7 +85,7 @@ Module Modbus_fkt
         Dim aSend As String 'Seriellebuchstaben
         Dim loop_i As Short
         Dim Sendeanforderung As String
-        aSend = Chr(TL_Mainform.Global_BusAdresse) & Chr(11)
+        aSend = Chr(TL_Mainform.Global_BusAdresse) & Chr(modbus_cmd_fetch_comm_event_counter)
 
         aHexstr = ""
         For loop_i = 1 To Len(aSend)
@@ -162,7 +162,7 @@ Module Modbus_fkt
 
             ' This frame starts at register 0, not 1 as in GetModBusStr. Len / 2 is exact because
             ' the length is now even.
-            aSend = Chr(TL_Mainform.Global_BusAdresse) & Chr(&H10) & Chr(0) & Chr(0) & Chr(0) & Chr(Len(APDU) / 2) & Chr(APDU.Length) & APDU
+            aSend = Chr(TL_Mainform.Global_BusAdresse) & Chr(modbus_cmd_preset_multiple_registers) & Chr(0) & Chr(0) & Chr(0) & Chr(Len(APDU) / 2) & Chr(APDU.Length) & APDU
 
             aHexstr = Allgemeinefkt.DecString2HexString(aSend)
             crc = getcrc(aHexstr)
@@ -171,7 +171,7 @@ Module Modbus_fkt
             ' Frame: address, &H10, start 0, count 1, byte count 2, two zero bytes, then CRC, 11
             ' bytes in all.
             APDU = Chr(0) & Chr(0) '2 Byte Payload'
-            aSend = Chr(TL_Mainform.Global_BusAdresse) & Chr(&H10) & Chr(0) & Chr(0) & Chr(0) & Chr(Len(APDU) / 2) & Chr(APDU.Length) & APDU
+            aSend = Chr(TL_Mainform.Global_BusAdresse) & Chr(modbus_cmd_preset_multiple_registers) & Chr(0) & Chr(0) & Chr(0) & Chr(Len(APDU) / 2) & Chr(APDU.Length) & APDU
 
             aHexstr = Allgemeinefkt.DecString2HexString(aSend)
             crc = getcrc(aHexstr)

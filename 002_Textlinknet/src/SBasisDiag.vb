@@ -6,7 +6,7 @@ Imports System.Runtime.InteropServices
 Public Class SBasisDiag
 
     ''' <summary>
-    ''' Index 0 of the baud list. SerialSettings_translater repeats this value as a literal.
+    ''' Index 0 of the baud list.
     ''' </summary>
     Const min_baudrate As Short = 300
 
@@ -324,13 +324,13 @@ Public Class SBasisDiag
     Private Function SerialSettings_translater(Optional ByVal Testsettings As String = "") As String
         Testsettings = CStr(ListBoxPort.Items.Item(ListBoxPort.TopIndex))
         ' Index 5 gives 300 × 2^5 = 9600.
-        Testsettings = Testsettings & "," & CStr(300 * Math.Pow(2, ListBoxBaud.TopIndex))
+        Testsettings = Testsettings & "," & CStr(min_baudrate * Math.Pow(2, ListBoxBaud.TopIndex))
         Testsettings = Testsettings & "," & CStr(ListBoxDataBits.TopIndex + 7)
 
         Testsettings = Testsettings & "," & Mid("NEO", ListBoxParity.TopIndex + 1, 1)
         Testsettings = Testsettings & "," & CStr(ListBoxStop.TopIndex + 1)
         ' This trailing field gives the loader the comma it reads the stop bits up to.
-        Testsettings = Testsettings & "," & CStr(512)
+        Testsettings = Testsettings & "," & CStr(TL_Mainform.default_SIOBuffer)
         Return (Testsettings)
     End Function
 
@@ -410,7 +410,7 @@ Public Class SBasisDiag
             ' Chr(6) and "2" both enable slave init. "3" means a reply without Chr(22). "1" (other
             ' address), "-1" (no reply), "fail" and any other text fall to the last case.
             Select Case package
-                Case Chr(6)
+                Case Chr(TL_Mainform.TA_Ack)
                     Failure_Label.Text = "The connection to TA125 is Ok"
                     Button_initSlave.Enabled = True
                     Failure_Label.Visible = True
@@ -490,7 +490,7 @@ Public Class SBasisDiag
         Else
             ' A read that timed out with no bytes gives "1". A failed read or a missing port gives
             ' the error text instead.
-            Read_String_from_Port = CStr(1)
+            Read_String_from_Port = "1"
         End If
     End Function
 
@@ -561,13 +561,13 @@ Public Class SBasisDiag
 
             Case Busprotocol.ModBus
 
-                modbusPackage = Modbus_fkt.GetModBusStr(CStr(".."))
+                modbusPackage = Modbus_fkt.GetModBusStr(Modbus_Testzeichen)
                 Write2Port(modbusPackage)
                 receivedPackage = Read_String_from_Port(20)
                 antwort = Mid$(Allgemeinefkt.DecString2HexString(receivedPackage), 3, 2)
                 Select Case antwort
                     Case "10"
-                        modbusPackage = Chr(6)
+                        modbusPackage = Chr(TL_Mainform.TA_Ack)
                     Case "90"
                         modbusPackage = Mid$(receivedPackage, 5, 2)
                     Case "83"
@@ -600,7 +600,7 @@ Public Class SBasisDiag
 
                 ' Second phase of at most 1 s, reading 20 bytes. Do … Loop Until sends at least
                 ' once even if the time has already passed.
-                wartezeit = CShort(1000)
+                wartezeit = 1000
                 t_ready = Now.AddMilliseconds(wartezeit)
                 Do
                     Application.DoEvents()
@@ -629,7 +629,7 @@ Public Class SBasisDiag
                         Write2Port(modbusPackage)
                         PackageStr = Read_String_from_Port(20)
                         If PackageStr.Length > 9 AndAlso Asc(PackageStr(9)) = 0 Then
-                            modbusPackage = Chr(6)
+                            modbusPackage = Chr(TL_Mainform.TA_Ack)
                         Else
                             modbusPackage = "2"
                         End If

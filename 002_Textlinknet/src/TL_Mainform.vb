@@ -154,11 +154,11 @@ Public Class TL_Mainform
         Set_Bus_protokoll_in_statusbar()
         CB_PageRecall.Items.Clear()
 
-        For I = 1 To 255
+        For I = 1 To maxSeitenAnzahl
             CB_Pageselect.Items.Add(CStr(I))
             CB_PageRecall.Items.Add(CStr(I))
         Next
-        CB_Pageselect.Text = CStr(1)
+        CB_Pageselect.Text = "1"
         Label1.Text = "1        10        20       30        40"
         Init_Variables()
         '-------------------
@@ -207,7 +207,7 @@ Public Class TL_Mainform
             SaveSetting(Name, "Settings", "MainWidth", CStr(Width))
             SaveSetting(Name, "Settings", "MainHeight", CStr(Height))
         End If
-        SaveSetting(Name, "Settings", "ComPort_Settings", CStr(ComPort_Settings))
+        SaveSetting(Name, "Settings", "ComPort_Settings", ComPort_Settings)
         SaveSetting(Name, "Settings", "Global_Busprotokoll", CStr(Global_Busprotokoll))
         SaveSetting(Name, "Settings", "Global_BusAdresse", CStr(Global_BusAdresse))
 
@@ -387,15 +387,15 @@ Public Class TL_Mainform
             For i = 0 To strTextZeilen.GetUpperBound(0)
                 sonderzeichen_in_zeile = Count_Sonderzeichen(strTextZeilen(i)) 'Anzahl der Sonderzeichen in Zeile holen
                 Select Case strTextZeilen(i).Length
-                    Case 40 + sonderzeichen_in_zeile
-                        If strTextZeilen(i)(strTextZeilen(i).Length - 1) <> Chr(20) Then
-                            strTextZeilen(i) &= Chr(20)
+                    Case maxTextanzeigeZeilenlength + sonderzeichen_in_zeile
+                        If strTextZeilen(i)(strTextZeilen(i).Length - 1) <> Code_RechterRand Then
+                            strTextZeilen(i) &= Code_RechterRand
                         Else
                             'Rechter Rand schon vorhanden -  Nicht zufügen
                         End If
-                    Case Is > 40 + sonderzeichen_in_zeile
+                    Case Is > maxTextanzeigeZeilenlength + sonderzeichen_in_zeile
 
-                        strTextZeilen(i) = Mid(strTextZeilen(i), 1, 40S)
+                        strTextZeilen(i) = Mid(strTextZeilen(i), 1, maxTextanzeigeZeilenlength)
                         If i < 3 Then
                             If i = strTextZeilen.GetUpperBound(0) Then
                                 strTextZeilen(i) = strTextZeilen(i) & Code_RechterRand & CR & LF
@@ -414,12 +414,12 @@ Public Class TL_Mainform
                         Select Case IndexChar20
                             Case -1
                                 'Nix gefunden
-                            Case 40 + sonderzeichen_in_zeile
+                            Case maxTextanzeigeZeilenlength + sonderzeichen_in_zeile
                                 'Alles i.O. Rechter Rand bei 40 Buchstaben
-                                strTextZeilen(i) = Mid(strTextZeilen(i), 1, 40 + sonderzeichen_in_zeile)
-                            Case Is < 40 + +sonderzeichen_in_zeile   'Chr(20) vorhanden aber nicht an der letzten position
+                                strTextZeilen(i) = Mid(strTextZeilen(i), 1, maxTextanzeigeZeilenlength + sonderzeichen_in_zeile)
+                            Case Is < maxTextanzeigeZeilenlength + sonderzeichen_in_zeile   'Chr(20) vorhanden aber nicht an der letzten position
                                 'Diese Zeile Kürzen, bis Chr(20) vorhanden ist, beim Cursorkarossell 
-                                strTextZeilen(i) = Mid(strTextZeilen(i), 1, CInt(strTextZeilen(i).Length - 1))
+                                strTextZeilen(i) = Mid(strTextZeilen(i), 1, strTextZeilen(i).Length - 1)
                         End Select
                 End Select
             Next i
@@ -477,7 +477,7 @@ Public Class TL_Mainform
         Static LetzteSeite As Short
 
         LetzteSeite += 1S
-        Page(1 + LetzteSeite - 1) = TextBoxPage.Text
+        Page(LetzteSeite) = TextBoxPage.Text
         If CB_Pageselect.Text <> "" Then
             LetzteSeite = CShort(Me.CB_Pageselect.Text) - 1S
         End If
@@ -506,7 +506,7 @@ Public Class TL_Mainform
 
     Private Sub Combox_pageselect_SelectedIndexChanged(ByVal eventSender As System.Object, ByVal eventArgs As System.EventArgs) Handles CB_Pageselect.SelectedIndexChanged
         'Wenn Enter gedrückt wurde oder aus der Listbox die Page ausgewählt wurde, kann CB_Pageselect_keydown aufgerufen werden um die aufrichtigkeit zu testen.
-        Combox_pageselect_KeyDown(CB_Pageselect, New System.Windows.Forms.KeyEventArgs(CType(Keys.Enter, Keys)))
+        Combox_pageselect_KeyDown(CB_Pageselect, New System.Windows.Forms.KeyEventArgs(Keys.Enter))
         Call Update_textboxes()
         ActualPage = CByte(CB_Pageselect.Text)
     End Sub
@@ -528,7 +528,6 @@ Public Class TL_Mainform
     Private Sub Combox_pageselect_KeyDown(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.KeyEventArgs) Handles CB_Pageselect.KeyDown
         Static BackupPageSelect As Integer
         Dim KeyCode As Short = CShort(eventArgs.KeyCode)
-        Dim Shift As Short = CShort(CInt(eventArgs.KeyData) \ 65536I)
 
         Select Case KeyCode
 
@@ -553,7 +552,6 @@ Public Class TL_Mainform
 
         Static BackupPageSelect As Integer
         Dim KeyCode As Short = CShort(eventArgs.KeyCode)
-        Dim Shift As Short = CShort(CInt(eventArgs.KeyData) \ 65536I)
 
         Select Case KeyCode
 
@@ -565,8 +563,8 @@ Public Class TL_Mainform
                 Select Case BackupPageSelect
                     Case Is < 1S
                         BackupPageSelect = 1S
-                    Case Is > 255S
-                        BackupPageSelect = 255S
+                    Case Is > maxSeitenAnzahl
+                        BackupPageSelect = maxSeitenAnzahl
                 End Select
                 Me.CB_PageRecall.Text = CStr(BackupPageSelect)
                 Me.CB_PageRecall.SelectionLength = 0
@@ -617,17 +615,17 @@ Public Class TL_Mainform
         Select Case Global_Busprotokoll
             Case 0
                 Me.CB_online.Checked = True
-                Send_Text2TA125(CStr(Clear_Page))
+                Send_Text2TA125(Clear_Page)
                 CB_online.Checked = False
 
             Case 1
                 Me.CB_online.Checked = True
-                Send_Text2TA125(CStr(Clear_Page))
+                Send_Text2TA125(Clear_Page)
                 CB_online.Checked = False
 
             Case 2
                 Me.CB_online.Checked = True
-                Me.CB_PageRecall.Text() = CStr(0)
+                Me.CB_PageRecall.Text() = "0"
                 Paketzähler = 1
                 MaxPaketzähler = 1
                 Blinder_Packetteiler(Sendetext_generieren(ESC_Clear & ESC_Home & ESC_NormalText & " "), Profibus_Packetgroesse)
@@ -648,7 +646,7 @@ Public Class TL_Mainform
                     Send_Text2TA125(ESC & "[" & Me.CB_PageRecall.Text & "T")
                     Send_Text2TA125(Variablen_fuellen_generieren)
                 Else
-                    Send_Text2TA125(CStr(Clear_Page))
+                    Send_Text2TA125(Clear_Page)
                     Send_Text2TA125(Sendetext_generieren(Me.TextBoxPage.Text))
                     If Me.StatusBar_main.Panels(0).Text = "Ok" Then Me.StatusBar_main.Panels(0).Text = "100% OK"
                 End If
@@ -702,7 +700,6 @@ Public Class TL_Mainform
                 Dim TH_P As String
                 SerialDiag = New SBasisDiag
                 Static TH As String = Profibus.Make_New_TA125_Handshake(".", 0, False)   '-->TA125 Handshake
-                Static Ausgabe_nummer As Boolean = False
                 Static Retrycounter As Integer
 
                 Timer_Profibus_zyklus.Enabled = False           '-->Wird nun über Timer_Profibus_zyklus.enabled verarbeitet
@@ -1033,7 +1030,7 @@ Public Class TL_Mainform
                         Dim e As System.EventArgs = EventArgs.Empty
                         MsgboxResult = MsgBox(msgvar, MsgBoxStyle.YesNo)
                         If MsgboxResult = MsgBoxResult.Yes Then
-                            SerialDiag.ZW_Busprotokoll = 2
+                            SerialDiag.ZW_Busprotokoll = SBasisDiag.Busprotocol.profibus
                             SerialDiag.Button_initSlave_Click(MsgboxResult, e)
                             CB_online.Checked = True
                             MsgBox(SerialDiag.Button_initSlave.Text)
@@ -1205,7 +1202,7 @@ Public Class TL_Mainform
 
                     onlinestatus = Me.CB_online.Checked
                     Me.CB_online.Checked = True
-                    Me.CB_PageRecall.Text = CStr((0))
+                    Me.CB_PageRecall.Text = "0"
                     Eingabe_elemente_Sperren(False)
                     StopBefehl = False
                     Me.StatusBar_main.Panels(2).Text = "Erasing .."
@@ -1323,11 +1320,10 @@ Public Class TL_Mainform
     End Sub
 
     Public Sub Vari_felder_laden()
-        Dim s As String
         Dim a As Integer
         Dim Bufferrtb() As String
         Dim pagenr As Byte
-        Dim varinr As String
+        Dim varinr As Integer
         Dim VariForm As VariForm
         Dim Vari_start As Integer
 
@@ -1342,19 +1338,17 @@ Public Class TL_Mainform
         Me.RTFBox_Anzeige.Select(Vari_start + Len(SuperZeichen_VariStart) + 1S, Me.RTFBox_Anzeige.TextLength())
 
         Me.RTFBox_Anzeige.Text = Me.RTFBox_Anzeige.SelectedText
-        s = Me.RTFBox_Anzeige.SelectedText
         Bufferrtb = Me.RTFBox_Anzeige.Lines
 
         For a = 0 To Bufferrtb.GetUpperBound(0)
             If Mid(Bufferrtb(a), 1S, VariablenVonPage.Length) = VariablenVonPage Then
                 pagenr = CByte(Mid(Bufferrtb(a), VariablenVonPage.Length, 4S))
-                s = Mid(Bufferrtb(a), VariablenVonPage.Length, 4S)
             ElseIf Bufferrtb(a) <> "" Then
-                varinr = CStr(CInt(Mid(Bufferrtb(a), 1S, 3S)))
-                TLVariable(CInt(varinr), pagenr).Inhalt = Mid(Bufferrtb(a), 11S, 32S)
-                TLVariable(CInt(varinr), pagenr).VTyp = CByte(Mid(Bufferrtb(a), 8S, 2S))
-                TLVariable(CInt(varinr), pagenr).VLaenge = CByte(Mid(Bufferrtb(a), 5S, 2S))
-                VariForm.Variablen_Typ_Test_u_write(TLVariable(CInt(varinr), pagenr), TLVariable(CInt(varinr), pagenr).VTyp, TLVariable(CInt(varinr), pagenr).Inhalt, VariForm.V1)
+                varinr = CInt(Mid(Bufferrtb(a), 1S, 3S))
+                TLVariable(varinr, pagenr).Inhalt = Mid(Bufferrtb(a), 11S, 32S)
+                TLVariable(varinr, pagenr).VTyp = CByte(Mid(Bufferrtb(a), 8S, 2S))
+                TLVariable(varinr, pagenr).VLaenge = CByte(Mid(Bufferrtb(a), 5S, 2S))
+                VariForm.Variablen_Typ_Test_u_write(TLVariable(varinr, pagenr), TLVariable(varinr, pagenr).VTyp, TLVariable(varinr, pagenr).Inhalt, VariForm.V1)
             End If
         Next
         Call Refresh_TextBoxVari(ActualPage)
@@ -1456,10 +1450,9 @@ Public Class TL_Mainform
         Dim ETXindex As Short
         Dim STXindex As Short
         Dim cutzsendstr As String
-        Dim Antwortindex As Short
-        If Len(einstr) > 255S Then
+        If Len(einstr) > STXETX_Packetgroesse Then
 
-            cutzsendstr = Mid(einstr, 1S, 255S)
+            cutzsendstr = Mid(einstr, 1S, STXETX_Packetgroesse)
             ETXindex = CShort(InStrRev(cutzsendstr, ETX))
             STXindex = CShort(InStrRev(cutzsendstr, STX))
             'Stx ist obligatorisch, wo kein STX ist kann auf keinen Fall eine ETX position haben.
@@ -1467,7 +1460,7 @@ Public Class TL_Mainform
                 If STXindex = 0S Then
                     RS232_Paket(MaxPaketzähler) = cutzsendstr
                     inc(MaxPaketzähler)
-                    STXETX_Paketteiler(Microsoft.VisualBasic.Right(einstr, Len(einstr) - 255S))
+                    STXETX_Paketteiler(Microsoft.VisualBasic.Right(einstr, Len(einstr) - STXETX_Packetgroesse))
                 ElseIf STXindex = 1 Then
                     'Kein Buchstabe vor STX -> Paketgröße zu klein
                     MsgBox("Could't send data to TA125 packet size is to small")
@@ -1478,12 +1471,12 @@ Public Class TL_Mainform
                 End If
             Else
                 If STXindex = 0S Then
-                    Antwortindex = CShort(MsgBox("Sendetext ist korrupt! - ETX ohne STX", MsgBoxStyle.Critical, "Fehler !"))
+                    MsgBox("Sendetext ist korrupt! - ETX ohne STX", MsgBoxStyle.Critical, "Fehler !")
                     Exit Sub
                 ElseIf ETXindex > STXindex Then
                     RS232_Paket(MaxPaketzähler) = cutzsendstr
                     inc(MaxPaketzähler)
-                    STXETX_Paketteiler(Microsoft.VisualBasic.Right(einstr, Len(einstr) - 255S))
+                    STXETX_Paketteiler(Microsoft.VisualBasic.Right(einstr, Len(einstr) - STXETX_Packetgroesse))
                 Else
                     RS232_Paket(MaxPaketzähler) = Microsoft.VisualBasic.Left(einstr, STXindex - 1S)
                     inc(MaxPaketzähler)
@@ -1564,9 +1557,6 @@ Public Class TL_Mainform
                                     wartezeit = 200
                                 End If
                                 DoneNext = Now.AddMilliseconds(wartezeit)
-                                If RS232_Paket(iLoop) <> vbNullString Then
-
-                                End If
                                 strAnswer = ""
                                 Do
                                     Application.DoEvents()
@@ -1587,7 +1577,7 @@ Public Class TL_Mainform
                                 End If
                             Next
                         Case 1
-                            If Mid(Sendetext, 2S, 1S) = Chr(16) Then
+                            If Mid(Sendetext, 2S, 1S) = Chr(modbus_cmd_preset_multiple_registers) Then
 
                                 SerialDiag.Write2Port(Sendetext)
                                 '##########################
@@ -1614,7 +1604,7 @@ Public Class TL_Mainform
                             Else
                                 SerialDiag.Write2Port(Create_PMR("", 0S, False))
                                 wartezeit = CInt(20 / ComPort_Set_typ.ioSpeed * 8 * 10 * (Serieller_Wartezeitfaktor * 20))
-                                DoneNext = Now.AddMilliseconds(CInt(wartezeit * 2))
+                                DoneNext = Now.AddMilliseconds(wartezeit * 2)
                                 Do
                                     Application.DoEvents()
                                 Loop Until Now > DoneNext
@@ -1702,9 +1692,9 @@ Public Class TL_Mainform
         Do
             antwort = SerialDiag.Read_String_from_Port(20S)
             Application.DoEvents()
-        Loop Until (Now > DoneNext) Or (Mid(antwort, 2S, 1S) = Chr(11))
+        Loop Until (Now > DoneNext) Or (Mid(antwort, 2S, 1S) = Chr(modbus_cmd_fetch_comm_event_counter))
         Select Case Mid(antwort, 2S, 1S)
-            Case Chr(11)
+            Case Chr(modbus_cmd_fetch_comm_event_counter)
                 paketz2 = 256 * Asc(Mid(antwort, 5S, 1S)) + Asc(Mid(antwort, 6S, 1S))
                 Return paketz2
             Case Chr(139)
