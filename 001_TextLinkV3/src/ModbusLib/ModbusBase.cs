@@ -66,8 +66,8 @@ namespace ModbusLib
 
         public static UInt16 mergeHiLo(byte hi, byte lo)
         {
-            UInt16 hiW = (byte)hi;
-            UInt16 loW = (byte)lo;
+            UInt16 hiW = hi;
+            UInt16 loW = lo;
             return (UInt16)((hiW << 8) | loW);
         }
 
@@ -503,7 +503,7 @@ namespace ModbusLib
                     {
                         String str = "";
                         byte objectId = data_[index++];
-                        byte length = (byte)data_[index++];
+                        byte length = data_[index++];
                         for (int j = 0; j < length; j++)
                         {
                             str = str + (char)data_[index++];

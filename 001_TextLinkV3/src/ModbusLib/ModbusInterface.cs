@@ -102,7 +102,7 @@ namespace ModbusLib
             return (int)ModbusBase.HOLDING_REGISTER_NO;
         }
 
-        #region IDispose
+        #region IDisposable
         protected virtual void Dispose(bool disposing)
         {
             if (frontEnd_ != null)

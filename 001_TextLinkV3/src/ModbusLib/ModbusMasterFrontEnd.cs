@@ -61,7 +61,7 @@ namespace ModbusLib
 
         protected abstract void closeConnection();
 
-        #region IDispose
+        #region IDisposable
         protected virtual void Dispose(bool disposing)
         {
             closeConnection();

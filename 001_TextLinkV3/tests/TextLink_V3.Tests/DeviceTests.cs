@@ -138,7 +138,7 @@ public class DeviceTests : IClassFixture<StandIn>
 
 		from = standIn.Output.Length;
 		ti.ErasePages();
-		ti.CancleTransfer();
+		ti.CancelTransfer();
 		Finished(ti);
 		Printed("TA125 page 1 erased", from);
 		Assert.DoesNotContain("TA125 page 255 erased", standIn.Output.Substring(from));

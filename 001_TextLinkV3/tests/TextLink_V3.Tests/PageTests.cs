@@ -143,12 +143,12 @@ public class PageTests
 		ClipBoardData data = model.GetCopyDataObject(selection);
 
 		model.ActivePageNumber = 2;
-		model.SetPasteDateObject(data, 0, 0);
+		model.SetPasteDataObject(data, 0, 0);
 		Assert.True(model.IsVariableUsed(2));
 		Assert.Equal(3, model.GetVariableLength(2));
 		Assert.Equal("Temp " + Var(2, 3) + "C", Text(model));
 
-		model.SetPasteDateObject("x", 0, 0);
+		model.SetPasteDataObject("x", 0, 0);
 		Assert.Equal("xTemp " + Var(2, 3) + "C", Text(model));
 	}
 

@@ -55,16 +55,16 @@ namespace TextLink_V3.Model
 						}
 					}
 
-					char escCharActuall = output.Text[i];
+					char currentChar = output.Text[i];
 
 					// is a variable
-					if (MVariable.IsVarChar(escCharActuall))
+					if (MVariable.IsVarChar(currentChar))
 					{
-						if (lastVar != page.VariableSet[MVariable.GetIndexForChar(escCharActuall)])
+						if (lastVar != page.VariableSet[MVariable.GetIndexForChar(currentChar)])
 						{
-							lastVar = page.VariableSet[MVariable.GetIndexForChar(escCharActuall)];
+							lastVar = page.VariableSet[MVariable.GetIndexForChar(currentChar)];
 							result += "\x1B[";
-							result += (MVariable.GetIndexForChar(escCharActuall) + 1).ToString();
+							result += (MVariable.GetIndexForChar(currentChar) + 1).ToString();
 							result = result + ";" + lastVar.Length.ToString();
 							result = result + ";" + lastVar.PostLength.ToString();
 							result = result + ";" + ((int)lastVar.Type).ToString();
@@ -74,7 +74,7 @@ namespace TextLink_V3.Model
 						}
 					}
 					// is a new line
-					else if (escCharActuall == '\n')
+					else if (currentChar == '\n')
 					{
 						if (lineCharCount < 40)
 						{
@@ -85,7 +85,7 @@ namespace TextLink_V3.Model
 					// is a normal char
 					else
 					{
-						result += escCharActuall.ToString();
+						result += currentChar.ToString();
 						lineCharCount++;
 					}
 				}
@@ -184,22 +184,22 @@ namespace TextLink_V3.Model
 
 		public static string getSetEndDelimiter(int ed)
 		{
-			{ return "\x1B[12;" + ed + "h"; }
+			return "\x1B[12;" + ed + "h";
 		}
 
 		public static string getSetStringTerminator(int st)
 		{
-			{ return "\x1B[13;" + st + "h"; }
+			return "\x1B[13;" + st + "h";
 		}
 
 		public static string getSetDataLength(int len)
 		{
-			{ return "\x1B[14;" + len + "h"; }
+			return "\x1B[14;" + len + "h";
 		}
 
 		public static string getSetSkip2(int skip)
 		{
-			{ return "\x1B[15;" + skip + "h"; }
+			return "\x1B[15;" + skip + "h";
 		}
 
 		public static string getSetIp(System.Net.IPAddress ip)
@@ -222,17 +222,17 @@ namespace TextLink_V3.Model
 
 		public static string getSetPort(int port)
 		{
-			{ return "\x1B[19;" + port + "h"; }
+			return "\x1B[19;" + port + "h";
 		}
 
 		public static string getSetDhcp(bool dhcp)
 		{
-			{ return "\x1B[20;" + (dhcp ? 1 : 0) + "h"; }
+			return "\x1B[20;" + (dhcp ? 1 : 0) + "h";
 		}
 
 		public static string getSetDinLogic(int dinNc)
 		{
-			{ return "\x1B[21;" + dinNc + "h"; }
+			return "\x1B[21;" + dinNc + "h";
 		}
 
 

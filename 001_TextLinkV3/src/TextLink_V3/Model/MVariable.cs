@@ -192,15 +192,15 @@ namespace TextLink_V3.Model
         // Kodierung / DeKodierung für Variablenmarkierungen
         public static char GetCharForIndex(int index)
         {
-            return (char) (0x2460 + index);
+            return (char) (varChar + index);
         }
         public static int GetIndexForChar(char c)
         {
-            return c - 0x2460;
+            return c - varChar;
         }
         public static bool IsVarChar(char c)
         {
-            return c >= '①' && c <= '⑧';
+            return c >= varChar && c <= '⑧';
         }
         // Konvertierung für die Datenhaltung
         public static VarType String2Type(string value)

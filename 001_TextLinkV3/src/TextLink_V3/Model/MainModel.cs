@@ -278,7 +278,7 @@ namespace TextLink_V3.Model
 			return new ClipBoardData(ModelRtbFunctions.RepairRtf(selection), ActivePage.VariableSet);
 		}
 
-		public void SetPasteDateObject(string text, int selectionStart, int selectionLength)
+		public void SetPasteDataObject(string text, int selectionStart, int selectionLength)
 		{
 			using (RichTextBox rtb = new RichTextBox())
 			{
@@ -286,11 +286,11 @@ namespace TextLink_V3.Model
 				rtb.Select(selectionStart, selectionLength);
 				rtb.SelectedText = text;
 
-				SetRtf(new TextLink_V3.Presenters.RtbParameter(rtb.Rtf, selectionStart + text.Length, 0));
+				SetRtf(new RtbParameter(rtb.Rtf, selectionStart + text.Length, 0));
 			}
 		}
 
-		public void SetPasteDateObject(ClipBoardData data, int selectionStart, int selectionLength)
+		public void SetPasteDataObject(ClipBoardData data, int selectionStart, int selectionLength)
 		{
 			using (RichTextBox rtb = new RichTextBox())
 			{
@@ -382,7 +382,7 @@ namespace TextLink_V3.Model
 
 		public int GetDeviceType()
 		{
-			{ return _config.settings.DeviceType; }
+			return _config.settings.DeviceType;
 		}
 
 		public void SetDeviceType(int value)

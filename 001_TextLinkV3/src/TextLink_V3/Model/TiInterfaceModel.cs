@@ -145,16 +145,16 @@ namespace TextLink_V3.Model
                             Thread.Sleep(200);
                         }
 
-                        byte[] dataToSrnd = new byte[(data.Length + 2) + 1];
-                        dataToSrnd[0] = 0x00;
-                        dataToSrnd[1] = 0x80;
+                        byte[] dataToSend = new byte[(data.Length + 2) + 1];
+                        dataToSend[0] = 0x00;
+                        dataToSend[1] = 0x80;
                         int indexToSend = 2;
                         foreach (char actChar in data)
                         {
-                            dataToSrnd[indexToSend++] = Convert.ToByte(actChar);
+                            dataToSend[indexToSend++] = Convert.ToByte(actChar);
                         }
-                        dataToSrnd[indexToSend++] = 0x00;
-                        if (_modbusMaster.writeRegisters(0, (byte)indexToSend, dataToSrnd))
+                        dataToSend[indexToSend++] = 0x00;
+                        if (_modbusMaster.writeRegisters(0, (byte)indexToSend, dataToSend))
                         {
                             throw new IOException();
                         }
@@ -284,8 +284,8 @@ namespace TextLink_V3.Model
         public Boolean IpAndPortIsValid()
         {
             var onlyDigits = Regex.Replace(_config.IpAddress, @"\b0+(\d+)", "$1");
-            Boolean isIp = IPAddress.TryParse(onlyDigits, out IPAddress valuIp);
-            Boolean isPort = UInt16.TryParse(_config.Port, out UInt16 valuPort);
+            Boolean isIp = IPAddress.TryParse(onlyDigits, out IPAddress ip);
+            Boolean isPort = UInt16.TryParse(_config.Port, out UInt16 port);
             return (isIp && isPort);
         }
 
@@ -339,7 +339,7 @@ namespace TextLink_V3.Model
             return _message2;
         }
 
-        public void CancleTransfer()
+        public void CancelTransfer()
         {
             _backgroundWorker?.CancelAsync();
         }
@@ -377,7 +377,7 @@ namespace TextLink_V3.Model
             _backgroundWorker.RunWorkerAsync();
         }
 
-        // ****************************************************** BakcgroundWorker ************************************************************ //
+        // ****************************************************** BackgroundWorker ************************************************************ //
 
         public TiInterfaceModel()
         {
@@ -444,7 +444,7 @@ namespace TextLink_V3.Model
 
         private void ErrorEvent()
         {
-            CancleTransfer();
+            CancelTransfer();
             Error?.Invoke(this, new EventArgs());
         }
 

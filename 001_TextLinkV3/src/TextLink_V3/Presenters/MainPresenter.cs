@@ -126,12 +126,12 @@ namespace TextLink_V3.Presenters
                 {
                     // Create own paste method with variables
                     ClipBoardData clipBoardData = (ClipBoardData)dataObject.GetData(ClipBoardData.Format.Name);
-                    _model.SetPasteDateObject(clipBoardData, evArgs.SelectionStart, evArgs.SelectionLength);
+                    _model.SetPasteDataObject(clipBoardData, evArgs.SelectionStart, evArgs.SelectionLength);
                 }
                 else if (dataObject.GetDataPresent(DataFormats.Text))
                 {
                     String text = dataObject.GetData(DataFormats.Text).ToString();
-                    _model.SetPasteDateObject(text, evArgs.SelectionStart, evArgs.SelectionLength);
+                    _model.SetPasteDataObject(text, evArgs.SelectionStart, evArgs.SelectionLength);
                 }
                 _viewEventsEnabled = true;
             }

@@ -32,7 +32,7 @@ namespace TextLink_V3.Presenters
         {
             _model = model;
             _view = view;
-            _view.Cancle += TransferCancled;
+            _view.Cancel += TransferCancelled;
 
             _model.Changed += ModelChanged;
             _model.TiInterface.Error += InterfaceError;
@@ -46,9 +46,9 @@ namespace TextLink_V3.Presenters
             MessageBox.Show(_model.TiInterface.ErrorString, "Comunication error", MessageBoxButtons.OK, MessageBoxIcon.Error);
         }
 
-        private void TransferCancled(object sender, EventArgs e)
+        private void TransferCancelled(object sender, EventArgs e)
         {
-            _model.TiInterface.CancleTransfer();
+            _model.TiInterface.CancelTransfer();
         }
 
         public void ModelChanged(object sender, EventArgs e)

@@ -11,14 +11,14 @@ namespace TextLink_V3.View
 		private readonly Label _message2 = new Label { Location = new Point(12, 36), Size = new Size(300, 20) };
 		private readonly ProgressBar _progress = new ProgressBar { Location = new Point(12, 62), Size = new Size(300, 22), Minimum = 0, Maximum = 100 };
 
-		public event EventHandler Cancle;
+		public event EventHandler Cancel;
 
 		public TiTransferStatusView() : base("", new Size(324, 130))
 		{
 			ControlBox = false;
 
 			var cancel = new Button { Text = "Cancel", Location = new Point(237, 95) };
-			cancel.Click += (sender, e) => Cancle?.Invoke(this, e);
+			cancel.Click += (sender, e) => Cancel?.Invoke(this, e);
 			Controls.AddRange(new Control[] { _message1, _message2, _progress, cancel });
 		}
 
