@@ -102,7 +102,6 @@ Module Modbus_fkt
     ''' </summary>
     Public Function Create_PMR(ByVal Text As String, ByVal PageNr As Byte, ByVal Set_DA As Boolean) As String
 
-        Dim effectiveLen As Integer
         Dim aHexstr As String
         Dim crc As Integer
         Dim aSend As String 'Seriellebuchstaben
@@ -150,7 +149,6 @@ Module Modbus_fkt
                 End If
             Next
 
-            effectiveLen = APDU.Length ' ab hier fertig maché
 
             ' Unlike GetModBusStr, an even length gets no extra bytes here; only an odd length is
             ' padded with one zero.

@@ -534,7 +534,7 @@ Public Class SBasisDiag
     Public Function Verbindungschnelltest(ByVal BusTyp As Short) As String
         'Überprüfung ob TI125 vorhanden
 
-        Dim modbusPackage As String = "-1"
+        Dim package As String = "-1"
         Dim receivedPackage As String
         Dim antwort As String
         Dim t_ready As Date
@@ -557,29 +557,29 @@ Public Class SBasisDiag
                     Application.DoEvents()
                 Loop Until Now > t_ready
 
-                modbusPackage = Read_String_from_Port(1)
+                package = Read_String_from_Port(1)
 
             Case Busprotocol.ModBus
 
-                modbusPackage = Modbus_fkt.GetModBusStr(Modbus_Testzeichen)
-                Write2Port(modbusPackage)
+                package = Modbus_fkt.GetModBusStr(Modbus_Testzeichen)
+                Write2Port(package)
                 receivedPackage = Read_String_from_Port(20)
                 antwort = Mid$(Allgemeinefkt.DecString2HexString(receivedPackage), 3, 2)
                 Select Case antwort
                     Case "10"
-                        modbusPackage = Chr(TL_Mainform.TA_Ack)
+                        package = Chr(TL_Mainform.TA_Ack)
                     Case "90"
-                        modbusPackage = Mid$(receivedPackage, 5, 2)
+                        package = Mid$(receivedPackage, 5, 2)
                     Case "83"
-                        modbusPackage = Mid$(receivedPackage, 5, 2)
+                        package = Mid$(receivedPackage, 5, 2)
                     Case Else
-                        modbusPackage = "fail"
+                        package = "fail"
                 End Select
 
             Case Busprotocol.profibus
 
                 'ausreichend Zeit lassen bis der Timer des TI125 Busses abläuft
-                modbusPackage = Profibus.MakeInitTelegramm(TL_Mainform.Global_BusAdresse)
+                package = Profibus.MakeInitTelegramm(TL_Mainform.Global_BusAdresse)
                 ' Timeoutzeit 1 slot + Zeit 
                 Failure_Label.Text = "Try"
                 Failure_Label.Visible = True
@@ -592,7 +592,7 @@ Public Class SBasisDiag
                 ' ends the loop.
                 Do
                     Application.DoEvents()
-                    Write2Port(modbusPackage)
+                    Write2Port(package)
                     receivedPackage = Read_String_from_Port(6)
                     Failure_Label.Text = Failure_Label.Text & "."
 
@@ -604,7 +604,7 @@ Public Class SBasisDiag
                 t_ready = Now.AddMilliseconds(wartezeit)
                 Do
                     Application.DoEvents()
-                    Write2Port(modbusPackage)
+                    Write2Port(package)
                     receivedPackage = Read_String_from_Port(20)
 
                 Loop Until Now > t_ready Or receivedPackage.Length > 2
@@ -617,37 +617,37 @@ Public Class SBasisDiag
                     ' pos and the result "3".
                     pos = receivedPackage.LastIndexOf(Chr(22)) - 1
                     If pos < 0 Then
-                        modbusPackage = "3"
+                        package = "3"
                         Exit Select
                     End If
                     ' Example: a byte of value 6 before the marker means bus address 5.
                     address = Asc(receivedPackage(pos)) - 1
 
                     If address = TL_Mainform.Global_BusAdresse Then
-                        modbusPackage = Profibus.makeAbschlussDiagnoseAnforderung(TL_Mainform.Global_BusAdresse)
+                        package = Profibus.makeAbschlussDiagnoseAnforderung(TL_Mainform.Global_BusAdresse)
 
-                        Write2Port(modbusPackage)
+                        Write2Port(package)
                         PackageStr = Read_String_from_Port(20)
                         If PackageStr.Length > 9 AndAlso Asc(PackageStr(9)) = 0 Then
-                            modbusPackage = Chr(TL_Mainform.TA_Ack)
+                            package = Chr(TL_Mainform.TA_Ack)
                         Else
-                            modbusPackage = "2"
+                            package = "2"
                         End If
                     Else
-                        modbusPackage = "1"
+                        package = "1"
 
                     End If
 
                 Else
 
-                    modbusPackage = "-1"
+                    package = "-1"
                 End If
 
 
         End Select
         ' Exit Select above lands here, so the port is closed on every path out of the test.
         ClosePort()
-        Return (modbusPackage)
+        Return (package)
 
     End Function
 End Class

@@ -217,7 +217,7 @@ Public Class TL_Mainform
         If Textlink_Modified Then
             Select Case MsgBox("Save Changes?", MsgBoxStyle.YesNoCancel Or MsgBoxStyle.Question)
                 Case MsgBoxResult.Yes
-                    File_save(Me.TextBoxPage, CType(TextBoxPage.Container, System.EventArgs))
+                    File_save(Me.TextBoxPage, Nothing)
                 Case MsgBoxResult.Cancel
                     e.Cancel = True
             End Select
@@ -237,7 +237,7 @@ Public Class TL_Mainform
         ByVal eventArgs As System.EventArgs) _
         Handles MenuItem_open.Click
 
-        Call File_Open(Me.TextBoxPage, CType(TextBoxPage.Container, System.EventArgs))
+        Call File_Open(Me.TextBoxPage, Nothing)
 
     End Sub
 
@@ -248,7 +248,7 @@ Public Class TL_Mainform
 
         Select Case Me.Text
             Case DefaultFileName
-                File_save(Me.TextBoxPage, CType(TextBoxPage.Container, System.EventArgs))
+                File_save(Me.TextBoxPage, Nothing)
             Case Else
                 Call PageArray_u_VariArray2rtfBox()                         '--> Seite in RTFBox
                 Me.RTFBox_Anzeige.SaveFile(Me.Text, RichTextBoxStreamType.RichText)
@@ -264,7 +264,7 @@ Public Class TL_Mainform
     ByVal eventArgs As System.EventArgs) _
     Handles MenuItem_saveas.Click
 
-        Call File_save(Me.TextBoxPage, CType(TextBoxPage.Container, System.EventArgs))
+        Call File_save(Me.TextBoxPage, Nothing)
 
     End Sub
 
@@ -307,7 +307,7 @@ Public Class TL_Mainform
     End Sub
 
     Private Sub MenuItem_EditVari_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem_EditVari.Click
-        TextBoxVari_DoubleClick("", AcceptButton)
+        TextBoxVari_DoubleClick("", Nothing)
     End Sub
 
     Private Sub MenuItem_CheckConnection_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem_CheckConnection.Click
@@ -816,9 +816,9 @@ Public Class TL_Mainform
             Case "New"
                 Call Toolbar_New()
             Case "Open"
-                Call File_Open(TextBoxPage, CType(TextBoxPage.Container, System.EventArgs))
+                Call File_Open(TextBoxPage, Nothing)
             Case "Save"
-                Call File_save(TextBoxPage, CType(TextBoxPage.Container, System.EventArgs))
+                Call File_save(TextBoxPage, Nothing)
             Case "Print"
                 SendeTimer.Enabled = True
             Case "XXL"
@@ -838,7 +838,7 @@ Public Class TL_Mainform
             Case "SetV"
                 Call Insert_Variables2TextboxPage()
             Case "Vari"
-                TextBoxVari_DoubleClick("", AcceptButton)
+                TextBoxVari_DoubleClick("", Nothing)
             Case "CHK"
                 Call Check_connection2TA125()
             Case "UPL"
@@ -861,7 +861,7 @@ Public Class TL_Mainform
                 Case MsgBoxResult.Cancel
                     Exit Sub
                 Case MsgBoxResult.Yes
-                    File_save(Me.TextBoxPage, CType(TextBoxPage.Container, System.EventArgs))
+                    File_save(Me.TextBoxPage, Nothing)
             End Select
         End If
         Me.TextBoxPage.ResetText()
