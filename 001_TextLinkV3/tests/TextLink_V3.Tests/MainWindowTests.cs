@@ -117,12 +117,14 @@ public class MainWindowTests
 			Assert.False(model.IsVariableUsed(1));
 			Assert.Equal("H", editor.Text);
 
+			editor.SelectedText = "o";
 			editor.Select(1, 0);
 			row.Checked = true;
-			editor.Select(editor.TextLength, 0);
-			Press(editor, Keys.Back);     // the variable before the cursor goes
+			editor.Select(1 + variable.Length, 0);
+			Press(editor, Keys.Back);     // the variable before the cursor goes, and the cursor stands where it began
 			Assert.False(model.IsVariableUsed(1));
-			Assert.Equal("H", editor.Text);
+			Assert.Equal("Ho", editor.Text);
+			Assert.Equal(1, editor.SelectionStart);
 		});
 	}
 

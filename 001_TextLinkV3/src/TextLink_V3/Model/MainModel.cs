@@ -79,6 +79,13 @@ namespace TextLink_V3.Model
 			if (ActivePage.VariableSet[number].Used)
 			{
 				ActivePage.VariableSet[number].Used = false;
+				using (RichTextBox rtb = new RichTextBox())
+				{
+					rtb.Rtf = ActivePage.Rtf;
+					TempVar tmpVar = new TempVar(rtb, MVariable.GetCharForIndex(number));
+					if (ActivePage.SelectionStart > tmpVar.Start)   // a cursor behind the variable moves back with the text
+						ActivePage.SelectionStart = Math.Max(tmpVar.Start, ActivePage.SelectionStart - tmpVar.Length);
+				}
 				ActivePage.Rtf = _mRtb.ValidateText(ActivePage.Rtf);
 				ChangedEvent();
 			}
