@@ -812,6 +812,7 @@ Public Class TL_Mainform
     End Sub
 
     Private Sub ToolBar1_ButtonClick(ByVal sender As System.Object, ByVal e As System.Windows.Forms.ToolBarButtonClickEventArgs) Handles ToolBar1.ButtonClick
+        ToolBar1.Capture = False   'Mono: die Toolbar hielte die Maus sonst bis zum Ende des Befehls, Cancel im Upload bekäme keinen Klick
         Select Case e.Button.Text
             Case "New"
                 Call Toolbar_New()
@@ -1099,6 +1100,7 @@ Public Class TL_Mainform
 
                 onlinestatus = Me.CB_online.Checked
                 Me.CB_online.Checked = True
+                Me.CB_PageRecall.Text = "0"
                 StopBefehl = False
 
                 For iLoop = 1 To maxSeitenAnzahl

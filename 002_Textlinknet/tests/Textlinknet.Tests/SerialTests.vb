@@ -143,7 +143,14 @@ Public Class SerialTests
             TL_Mainform.ComPort_Settings = "8,9600,8,N,1,512"
             form.MenuItem_Upload.PerformClick()
             TL_Mainform.ComPort_Settings = "7,9600,8,N,1,512"
-            form.MenuItem_Upload.PerformClick()
+            ' UPL pressed with the mouse: the tool bar lets the mouse go before it uploads, so Cancel can take a click
+            Dim held As Boolean = True
+            AddHandler form.TextBoxPage.EnabledChanged, Sub() If Not form.TextBoxPage.Enabled Then held = form.ToolBar1.Capture
+            Dim upl As Drawing.Rectangle = form.ToolBar1.Buttons.Cast(Of ToolBarButton).Single(Function(b) b.Text = "UPL").Rectangle
+            Dim at As New IntPtr((upl.Y + 5) << 16 Or (upl.X + 5))
+            Call0(form.ToolBar1, "WndProc", Message.Create(form.ToolBar1.Handle, &H201, New IntPtr(1), at)) 'WM_LBUTTONDOWN
+            Call0(form.ToolBar1, "WndProc", Message.Create(form.ToolBar1.Handle, &H202, IntPtr.Zero, at))   'WM_LBUTTONUP
+            Assert.False(held)
             Assert.True(standIn.WaitFor("TA125 received: <ESC>[2J<ESC>[H<ESC>[0m " & vbLf), standIn.Output)
             Assert.Contains("TA125 page 1 stored: <ESC>[2J<ESC>[H<ESC>[0mHello TA125" & vbLf, standIn.Output)
             Dim recalled As Integer = standIn.Output.Length
@@ -209,6 +216,10 @@ Public Class SerialTests
             form.TextBoxPage.Text = "One"
             form.CB_Pageselect.SelectedIndex = 1
             form.TextBoxPage.Text = String.Join(vbCrLf, Enumerable.Repeat(New String("2"c, 40), 4))
+            ' a page recalled on the control tab does not stand in for the pages uploaded from the edit tab
+            form.TabControl1.SelectedIndex = 1
+            form.CB_PageRecall.SelectedIndex = 0
+            form.TabControl1.SelectedIndex = 0
             ' the stand-in ends once page 1 is stored; past 30 s the test itself lets the upload go
             Dim released As Boolean, until As Date = Now.AddSeconds(30)
             Dim watch As New Timer With {.Interval = 100, .Enabled = True}
@@ -219,6 +230,7 @@ Public Class SerialTests
             form.MenuItem_Upload.PerformClick()
             watch.Dispose()
             Assert.False(released, "the upload waited on for a slave that was gone")
+            Assert.Contains("TA125 page 1 stored: <ESC>[2J<ESC>[H<ESC>[0mOne", standIn.Output)
         End Using
     End Sub
 
